@@ -24,6 +24,62 @@ Public Class DataModel
         _Statistiche = New Statistica(Me)
     End Sub
 
+    Private mstrNomeStudio As String = ""
+    Public Property NomeStudio() As String
+        Get
+            Return mstrNomeStudio
+        End Get
+        Set(ByVal value As String)
+            If mstrNomeStudio <> value Then
+                mstrNomeStudio = value
+                SetModified()
+                NotifyPropertyChanged("NomeStudio")
+            End If
+        End Set
+    End Property
+
+    Private mstrIndirizzoStudio As String = ""
+    Public Property IndirizzoStudio() As String
+        Get
+            Return mstrIndirizzoStudio
+        End Get
+        Set(ByVal value As String)
+            If mstrIndirizzoStudio <> value Then
+                mstrIndirizzoStudio = value
+                SetModified()
+                NotifyPropertyChanged("IndirizzoStudio")
+            End If
+        End Set
+    End Property
+
+    Private mstrNomeCommittente As String = ""
+    Public Property NomeCommittente() As String
+        Get
+            Return mstrNomeCommittente
+        End Get
+        Set(ByVal value As String)
+            If mstrNomeCommittente <> value Then
+                mstrNomeCommittente = value
+                SetModified()
+                NotifyPropertyChanged("NomeCommittente")
+            End If
+        End Set
+    End Property
+
+    Private mstrIndirizzoCommittente As String = ""
+    Public Property IndirizzoCommittente() As String
+        Get
+            Return mstrIndirizzoCommittente
+        End Get
+        Set(ByVal value As String)
+            If mstrIndirizzoCommittente <> value Then
+                mstrIndirizzoCommittente = value
+                SetModified()
+                NotifyPropertyChanged("IndirizzoCommittente")
+            End If
+        End Set
+    End Property
+
     Private mstrNomeProgettista As String = ""
     Public Property NomeProgettista() As String
         Get

@@ -354,7 +354,7 @@ Public Class Radiatore
     Public Property CoeffC_UNI10200() As Integer
         Get
             ' Every listed type has a fixed coefficient. Only types outside the list, such as
-            ' Definita_utente or Nessuna, use the value stored through the setter.
+            ' Personalizzata or Nessuna, use the value stored through the setter.
             Select Case TipologiaRadiatoreUNI10200
                 Case eTipologiaRadiatoreUNI10200.Ghisa_ColonnePiccole_Mozzo50mm
                     CoeffC_UNI10200 = 18000
@@ -595,8 +595,8 @@ Public Class Radiatore
     Public ReadOnly Property TpRadUNI10200ReadOnlyCoeffC() As Boolean
         Get
             ' True for every fixed-coefficient type and also for Nessuna, so the coefficient is
-            ' editable only for Definita_utente.
-            Return TipologiaRadiatoreUNI10200 <> eTipologiaRadiatoreUNI10200.Definita_utente
+            ' editable only for Personalizzata.
+            Return TipologiaRadiatoreUNI10200 <> eTipologiaRadiatoreUNI10200.Personalizzata
         End Get
     End Property
     <XmlIgnore()>

@@ -15,7 +15,7 @@ Partial Public Class frmMain
     ''' must exist in every source version. Guarded columns may be absent, and then the object keeps
     ''' its current value. A null field becomes an empty string, 0 or False.
     ''' </summary>
-    Private Function EC710V2toV3_Model(ByRef robjItem As EcArch.Radiatore,
+    Private Function EC710V2toV3_Model(ByRef robjItem As Radiatore,
                                        ByVal objReader As OleDbDataReader) As Boolean
         With robjItem
             .Descrizione = NullDef(objReader("Descrizione"), "").ToString
@@ -131,15 +131,15 @@ Partial Public Class frmMain
     End Function
 
     ''' <summary>
-    ''' Maps a two-digit diameter code to a tube size. Only AccCin uses the inch sizes "01" to "04",
+    ''' Maps a two-digit diameter code to a tube size. Only Ferro uses the inch sizes "01" to "04",
     ''' and every other material uses the millimetre sizes "01" to "05". Matching is exact, so "1",
-    ''' or "05" with AccCin, gives None.
+    ''' or "05" with Ferro, gives None.
     ''' </summary>
     Private Function DiametroTubo(vstrDiam As String,
                                   vintMateriale As eMaterialeTubo) As eDiamTubo
 
         Select Case vintMateriale
-            Case eMaterialeTubo.AccCin
+            Case eMaterialeTubo.Ferro
                 Select Case vstrDiam
                     Case "01" : Return eDiamTubo.INCH_3_8
                     Case "02" : Return eDiamTubo.INCH_1_2
@@ -167,7 +167,7 @@ Partial Public Class frmMain
     ''' Overload for curve rows. Both columns must exist; a null Posizione becomes an empty string
     ''' and a null Kv becomes 0.
     ''' </summary>
-    Private Function EC710V2toV3_Model(ByRef robjItem As EcArch.RadCurva,
+    Private Function EC710V2toV3_Model(ByRef robjItem As RadCurva,
                                        ByVal objReader As OleDbDataReader) As Boolean
         With robjItem
             .Posizione = NullDef(objReader("Posizione"), "").ToString

@@ -6,9 +6,6 @@ Imports System.Data.OleDb
 Partial Public Class frmMain
     Inherits Form
 
-    Private Const ECARCH_USDB_NAME_ACE As String = "USLibrary.data"
-    Private Const ECARCH_USDB_NAME_SQLCE As String = "ECLibrary.sdf"
-
     ''' <summary>
     ''' Converts the Access user archive into the SQL Server Compact archive in the same folder. It
     ''' runs only when the .sdf file exists and reports a version from 2.10 to 2.14. Any other

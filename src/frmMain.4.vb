@@ -8,10 +8,6 @@ Imports Microsoft.Office.Interop.Access.Dao
 Partial Public Class frmMain
     Inherits Form
 
-    Private Const ECARCH_USDB_NAME_ACE As String = "USLibrary.data"
-
-    Private Const ECARCH_USDB_NAME_SQLCE As String = "ECLibrary.sdf"
-
     'la usiamo solo nel caso di data sources in formato ACE + SQL 
     'quando viene passata in modalità silente si evita la visualizzazione di messaggi e le istanze 
     'di connessioni esclusive/condivise verso database sqlce restano aperte come nel caso di database condivis

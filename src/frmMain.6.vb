@@ -7,12 +7,6 @@ Imports Valvano.EcBase
 Partial Public Class frmMain
     Inherits System.Windows.Forms.Form
 
-    ''' <summary>
-    ''' This is the compact-database file name, joined to mstrArchUsPath for every SqlCE check and
-    ''' upgrade.
-    ''' </summary>
-    Private Const ECARCH_USDB_NAME_SQLCE As String = "ECLibrary.sdf"
-
     ' DB Utente del DB Archivi (ver. 2.13)
 
     ' DB Utente del DB Archivi (ver. 2.12)

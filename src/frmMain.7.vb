@@ -17,16 +17,6 @@ Partial Public Class frmMain
 
 #Region "Variabili e costanti"
 
-    ''' <summary>
-    ''' Each fuel is a single bit, so one record can hold several fuels at once. For example,
-    ''' &amp;H20 is 32 (wood), &amp;H40 is 64 (oil), &amp;H80 is 128 (pellet), &amp;H100 is 256
-    ''' (coal) and &amp;H200 is 512 (biodiesel).
-    ''' </summary>
-    Private Const COMBUSTIBILE_LEGNAME_BIT As Integer = &H20
-    Private Const COMBUSTIBILE_OLIO_BIT As Integer = &H40
-    Private Const COMBUSTIBILE_PELLET_BIT As Integer = &H80
-    Private Const COMBUSTIBILE_CARBONE_BIT As Integer = &H100
-    Private Const COMBUSTIBILE_BIODIESEL_BIT As Integer = &H200
 
 #End Region
 
@@ -671,7 +661,7 @@ Partial Public Class frmMain
     ''' DAO call fails.
     ''' </summary>
     Private Function AddField(tbdTable As Microsoft.Office.Interop.Access.Dao.TableDef, vstrName As String, vintType As Microsoft.Office.Interop.Access.Dao.DataTypeEnum, _
-                              vintLenght As Integer, Optional vvntDefault As Object = Nothing, _
+                              Optional vintLenght As Integer = 0, Optional vvntDefault As Object = Nothing, _
                               Optional vblnZeroLenght As Boolean = True, Optional vblnRequired As Boolean = False, _
                               Optional vblnAutoIncr As Boolean = False) As Boolean
         Try
