@@ -63,7 +63,7 @@ Public Class AnagraficaTests
              "INSERT INTO tabPersonaleDitte SELECT 5, IDPersona, 2 FROM tabAnagrafica WHERE IDPersona >= 10")
         ImportaDallaFinestra(strDir)
         Assert.Equal({12, 40, 41, 42, 43, 44}, Query(strArch, DITTE).Select(Function(r) CInt(r(0))).ToArray())
-        Dim lstRossi = Query(strArch, OPERATORI & "").Where(Function(r) CInt(r(1)) = 41).ToList()
+        Dim lstRossi = Query(strArch, OPERATORI).Where(Function(r) CInt(r(1)) = 41).ToList()
         Assert.Equal(99, lstRossi.Count)
         Assert.Equal(4101, CInt(lstRossi.First()(0)))
         Assert.Equal(4199, CInt(lstRossi.Last()(0)))
