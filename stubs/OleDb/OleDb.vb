@@ -119,6 +119,135 @@ Namespace Global.System.Data.OleDb
             End Get
         End Property
 
+        ''' <summary>
+        ''' Tables linked through DAO: their name here, the table in the source file and the
+        ''' connect string (";DATABASE=file;pwd=..."). Access keeps them in its system table.
+        ''' </summary>
+        Friend Const LINKS_TABLE As String = "MSysObjects"
+
+        ' Source files attached to this connection, the least recently used first: SQLite
+        ' attaches at most 10.
+        Private ReadOnly mlstAttached As New List(Of KeyValuePair(Of String, String))
+        Private mintAliases As Integer
+
+        Friend Function HasTable(ByVal vstrName As String) As Boolean
+            Using cmdSql As New SqliteCommand("SELECT COUNT(*) FROM sqlite_master WHERE type = 'table' AND name = @n COLLATE NOCASE", Sqlite)
+                cmdSql.Parameters.AddWithValue("@n", vstrName)
+                Return CInt(cmdSql.ExecuteScalar()) > 0
+            End Using
+        End Function
+
+        ''' <summary>
+        ''' The file named by a link's connect string.
+        ''' </summary>
+        Friend Shared Function LinkedFile(ByVal vstrConnect As String) As String
+            Dim objFile = Regex.Match(vstrConnect, ";\s*DATABASE=([^;]*)", RegexOptions.IgnoreCase)
+            Return LocalPath(objFile.Groups(1).Value)
+        End Function
+
+        ''' <summary>
+        ''' The statement with each linked table, where a table stands (after FROM, JOIN, UPDATE,
+        ''' INTO or TABLE), named in its attached source file.
+        ''' </summary>
+        Friend Function ResolveLinks(ByVal vstrSql As String) As String
+            If Not HasTable(LINKS_TABLE) Then Return vstrSql
+            Dim dicLinks As New Dictionary(Of String, String())(StringComparer.OrdinalIgnoreCase)
+            Using cmdSql As New SqliteCommand("SELECT Name, ForeignName, Connect FROM " & LINKS_TABLE, Sqlite)
+                Using rdLinks = cmdSql.ExecuteReader()
+                    While rdLinks.Read()
+                        dicLinks(rdLinks.GetString(0)) = {rdLinks.GetString(1), LinkedFile(rdLinks.GetString(2))}
+                    End While
+                End Using
+            End Using
+            Dim lstFiles As New List(Of String)
+            Return Regex.Replace(vstrSql, "(?<=\b(?:FROM|JOIN|UPDATE|INTO|TABLE)\s+)(?:\[([^\]]+)\]|(\w+))",
+                Function(m)
+                    Dim strName = m.Groups(1).Value & m.Groups(2).Value
+                    If Not dicLinks.ContainsKey(strName) Then Return m.Value
+                    lstFiles.Add(dicLinks(strName)(1))
+                    Return Attach(dicLinks(strName)(1), lstFiles) & ".[" & dicLinks(strName)(0) & "]"
+                End Function, RegexOptions.IgnoreCase)
+        End Function
+
+        ''' <summary>
+        ''' The schema name of the attached file; when 10 are attached, one that this statement
+        ''' does not need and no open reader holds is detached first.
+        ''' </summary>
+        Private Function Attach(ByVal vstrFile As String, ByVal vlstNeeded As List(Of String)) As String
+            Dim strKey = Path.GetFullPath(vstrFile)
+            Dim intFound = mlstAttached.FindIndex(Function(p) p.Key = strKey)
+            If intFound >= 0 Then
+                Dim objItem = mlstAttached(intFound)
+                mlstAttached.RemoveAt(intFound)
+                mlstAttached.Add(objItem)
+                Return objItem.Value
+            End If
+            If Not File.Exists(strKey) Then Throw New FileNotFoundException("File non trovato: " & vstrFile, vstrFile)
+            For intI = 0 To mlstAttached.Count - 1
+                If mlstAttached.Count < 10 Then Exit For
+                If vlstNeeded.Exists(Function(f) Path.GetFullPath(f) = mlstAttached(intI).Key) Then Continue For
+                Try
+                    Using cmdSql As New SqliteCommand("DETACH DATABASE " & mlstAttached(intI).Value, Sqlite)
+                        cmdSql.ExecuteNonQuery()
+                    End Using
+                    mlstAttached.RemoveAt(intI)
+                    Exit For
+                Catch ex As SqliteException
+                End Try
+            Next
+            mintAliases += 1
+            Dim strAlias = "lnk" & mintAliases
+            Using cmdSql As New SqliteCommand("ATTACH DATABASE @f AS " & strAlias, Sqlite)
+                cmdSql.Parameters.AddWithValue("@f", strKey)
+                cmdSql.ExecuteNonQuery()
+            End Using
+            mlstAttached.Add(New KeyValuePair(Of String, String)(strKey, strAlias))
+            Return strAlias
+        End Function
+
+        ''' <summary>
+        ''' Rebuilds a table, which SQLite cannot alter in place, with the definition that
+        ''' vfnDefinition makes of its columns and constraints; its rows and indexes are kept.
+        ''' </summary>
+        Friend Sub RebuildTable(ByVal vstrTable As String, ByVal vfnDefinition As Func(Of List(Of String), List(Of String)))
+            Dim strCreate As String = Nothing
+            Dim lstIndexes As New List(Of String)
+            Using cmdSql As New SqliteCommand("SELECT type, sql FROM sqlite_master WHERE tbl_name = @n COLLATE NOCASE AND sql IS NOT NULL", Sqlite)
+                cmdSql.Parameters.AddWithValue("@n", vstrTable)
+                Using rdSchema = cmdSql.ExecuteReader()
+                    While rdSchema.Read()
+                        If rdSchema.GetString(0) = "table" Then strCreate = rdSchema.GetString(1) Else lstIndexes.Add(rdSchema.GetString(1))
+                    End While
+                End Using
+            End Using
+            If strCreate Is Nothing Then Throw New InvalidOperationException("Tabella non trovata: " & vstrTable)
+            ' The parts between the outer parentheses, split at the commas outside parentheses.
+            Dim strBody = strCreate.Substring(strCreate.IndexOf("("c) + 1, strCreate.LastIndexOf(")"c) - strCreate.IndexOf("("c) - 1)
+            Dim lstParts As New List(Of String)
+            Dim intDepth = 0, intStart = 0
+            For intI = 0 To strBody.Length - 1
+                If strBody(intI) = "("c Then intDepth += 1
+                If strBody(intI) = ")"c Then intDepth -= 1
+                If strBody(intI) = ","c AndAlso intDepth = 0 Then
+                    lstParts.Add(strBody.Substring(intStart, intI - intStart).Trim())
+                    intStart = intI + 1
+                End If
+            Next
+            lstParts.Add(strBody.Substring(intStart).Trim())
+            Dim strTemp = "[" & vstrTable & "_rebuild]"
+            Using trnRebuild = Sqlite.BeginTransaction()
+                For Each strSql In {"CREATE TABLE " & strTemp & " (" & String.Join(", ", vfnDefinition(lstParts)) & ")",
+                                    "INSERT INTO " & strTemp & " SELECT * FROM [" & vstrTable & "]",
+                                    "DROP TABLE [" & vstrTable & "]",
+                                    "ALTER TABLE " & strTemp & " RENAME TO [" & vstrTable & "]"}.Concat(lstIndexes)
+                    Using cmdSql As New SqliteCommand(strSql, Sqlite, trnRebuild)
+                        cmdSql.ExecuteNonQuery()
+                    End Using
+                Next
+                trnRebuild.Commit()
+            End Using
+        End Sub
+
         Public Overrides Sub ChangeDatabase(ByVal databaseName As String)
             Throw New NotSupportedException()
         End Sub
@@ -156,7 +285,40 @@ Namespace Global.System.Data.OleDb
             ' SELECT TOP n ... becomes SELECT ... LIMIT n.
             Dim objTop = Regex.Match(strSql, "^SELECT\s+TOP\s+(\d+)\s+", RegexOptions.IgnoreCase)
             If objTop.Success Then strSql = "SELECT " & strSql.Substring(objTop.Length) & " LIMIT " & objTop.Groups(1).Value
-            Return New SqliteCommand(strSql, Connection.Sqlite)
+            ' Access's UPDATE A, B SET B.x = A.y WHERE ... becomes UPDATE B SET x = A.y FROM A WHERE ...
+            Dim objJoin = Regex.Match(strSql, "^UPDATE\s+(\w+)\s*,\s*(\w+)\s+SET\s+(\w+)\.(.*?)\s+WHERE\s+(.*)$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
+            If objJoin.Success Then
+                Dim strTarget = objJoin.Groups(3).Value
+                Dim strSource = If(String.Compare(strTarget, objJoin.Groups(1).Value, True) = 0, objJoin.Groups(2).Value, objJoin.Groups(1).Value)
+                Dim strSet = Regex.Replace(objJoin.Groups(4).Value, "(?<=,\s*)" & strTarget & "\.(?=\w+\s*=)", "", RegexOptions.IgnoreCase)
+                strSql = "UPDATE " & strTarget & " SET " & strSet & " FROM " & strSource & " WHERE " & objJoin.Groups(5).Value
+            End If
+            Return New SqliteCommand(Connection.ResolveLinks(strSql), Connection.Sqlite)
+        End Function
+
+        ''' <summary>
+        ''' SQL Server Compact's ALTER TABLE ... ALTER COLUMN ... SET DEFAULT and ALTER TABLE ... ADD
+        ''' CONSTRAINT, which SQLite lacks, done by rebuilding the table; False for any other statement.
+        ''' </summary>
+        Private Function AlterByRebuild() As Boolean
+            Dim objDefault = Regex.Match(CommandText.Trim(), "^ALTER\s+TABLE\s+\[?(\w+)\]?\s+ALTER\s+COLUMN\s+\[?(\w+)\]?\s+SET\s+DEFAULT\s+(.+)$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
+            Dim objConstraint = Regex.Match(CommandText.Trim(), "^ALTER\s+TABLE\s+\[?(\w+)\]?\s+ADD\s+(CONSTRAINT\s.+)$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
+            If objDefault.Success Then
+                Connection.RebuildTable(objDefault.Groups(1).Value,
+                    Function(lstParts)
+                        Dim intColumn = lstParts.FindIndex(Function(p) Regex.IsMatch(p, "^[\[""`]?" & objDefault.Groups(2).Value & "[\]""`]?\s", RegexOptions.IgnoreCase))
+                        If intColumn < 0 Then Throw New InvalidOperationException("Colonna non trovata: " & objDefault.Groups(2).Value)
+                        lstParts(intColumn) = Regex.Replace(lstParts(intColumn), "\s+DEFAULT\s+(\([^)]*\)|'[^']*'|\S+)", "", RegexOptions.IgnoreCase) & " DEFAULT " & objDefault.Groups(3).Value
+                        Return lstParts
+                    End Function)
+            ElseIf objConstraint.Success Then
+                Connection.RebuildTable(objConstraint.Groups(1).Value,
+                    Function(lstParts)
+                        lstParts.Add(objConstraint.Groups(2).Value)
+                        Return lstParts
+                    End Function)
+            End If
+            Return objDefault.Success OrElse objConstraint.Success
         End Function
 
         Public Function ExecuteReader() As OleDbDataReader
@@ -164,6 +326,7 @@ Namespace Global.System.Data.OleDb
         End Function
 
         Public Function ExecuteNonQuery() As Integer
+            If AlterByRebuild() Then Return 0
             Using cmdSqlite = SqliteCommand()
                 Return cmdSqlite.ExecuteNonQuery()
             End Using
