@@ -113,4 +113,29 @@ Public Class ArchiviTests
         Assert.Equal(abytSdf, File.ReadAllBytes(strSdf))
     End Sub
 
+    <Fact>
+    Public Sub AFailedStepStopsTheConversionWhereItIs()
+        ' A SQL CE step that fails (a field its default needs is missing) leaves 2.10 and the
+        ' Access archive untouched.
+        Dim strDir = Archivio("2.10")
+        Exec(Path.Combine(strDir, "ECLibrary.sdf"), "ALTER TABLE DATI2601 DROP COLUMN Posizione")
+        Assert.Equal(0, RunMiroTro(strDir, 120, "ACE2SQLCE", strDir))
+        Assert.Equal({"2.10"}, Righe(Path.Combine(strDir, "ECLibrary.sdf"), "SELECT Versione FROM Versione"))
+        Assert.Equal({"2.7"}, Righe(Path.Combine(strDir, "ECDitte.dat"), "SELECT Versione FROM _DBInfo"))
+        ' A link that cannot reach its catalogue stops it before the Access upgrades; an Access step
+        ' that fails (a field it changes is missing) stops it before the copy, at the version reached.
+        For Each strCase In {"Uta", "Vari"}
+            strDir = Archivio("2.14")
+            If strCase = "Uta" Then File.Delete(Path.Combine(strDir, "ECUta.dat")) Else Exec(Path.Combine(strDir, "ECVari.dat"), "ALTER TABLE DATI DROP COLUMN Tipo")
+            Assert.Equal(0, RunMiroTro(strDir, 120, "ACE2SQLCE", strDir))
+            Assert.Equal({If(strCase = "Uta", "2.7", "2.9")}, Righe(Path.Combine(strDir, "ECDitte.dat"), "SELECT Versione FROM _DBInfo"))
+            Assert.Equal({"2.14"}, Righe(Path.Combine(strDir, "ECLibrary.sdf"), "SELECT Versione FROM Versione"))
+            Assert.Equal({"-1", "7"}, Righe(Path.Combine(strDir, "ECLibrary.sdf"), "SELECT Codice FROM DITTE0 ORDER BY Codice"))
+        Next
+        ' Without ECLibrary.sdf there is nothing to do, and no file is made.
+        File.Delete(Path.Combine(strDir, "ECLibrary.sdf"))
+        Assert.Equal(0, RunMiroTro(strDir, 120, "ACE2SQLCE", strDir))
+        Assert.False(File.Exists(Path.Combine(strDir, "ECLibrary.sdf")))
+    End Sub
+
 End Class

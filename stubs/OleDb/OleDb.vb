@@ -1,6 +1,8 @@
 ' Stand-in for System.Data.OleDb with the Access (ACE) and SQL Server Compact providers, which
 ' Mono lacks: every file the program opens (.data, .mdb, .dat, .sdf) is a SQLite database at the
-' same path, reached through Mono.Data.Sqlite; the program's SQL is brought to SQLite's form.
+' same path, reached through Mono.Data.Sqlite; the program's SQL is brought to SQLite's form,
+' tables linked through DAO are reached in their files, and SQL Server Compact's ALTERs that
+' SQLite lacks rebuild the table.
 Imports System.Data.Common
 Imports System.IO
 Imports System.Text.RegularExpressions
