@@ -4,7 +4,6 @@
 ' and written through its OLE DB connection.
 Imports System.Data.OleDb
 Imports System.Globalization
-Imports Mono.Data.Sqlite
 
 Namespace Global.Microsoft.Office.Interop.Access.Dao
 
@@ -61,14 +60,6 @@ Namespace Global.Microsoft.Office.Interop.Access.Dao
         Public Sub Close()
             Connection.Close()
         End Sub
-
-        Friend Function Command(ByVal vstrSql As String, ByVal ParamArray aobjValues() As Object) As SqliteCommand
-            Dim cmdSql As New SqliteCommand(vstrSql, Connection.Sqlite)
-            For intI = 0 To aobjValues.Length - 1
-                cmdSql.Parameters.AddWithValue("@p" & intI, aobjValues(intI))
-            Next
-            Return cmdSql
-        End Function
     End Class
 
     Public Class TableDefs
@@ -90,12 +81,12 @@ Namespace Global.Microsoft.Office.Interop.Access.Dao
         ''' </summary>
         Public Sub Delete(ByVal vstrName As String)
             If mdbData.Connection.HasTable(OleDbConnection.LINKS_TABLE) Then
-                Using cmdSql = mdbData.Command("DELETE FROM " & OleDbConnection.LINKS_TABLE & " WHERE Name = @p0 COLLATE NOCASE", vstrName)
+                Using cmdSql = mdbData.Connection.Command("DELETE FROM " & OleDbConnection.LINKS_TABLE & " WHERE Name = @p0 COLLATE NOCASE", vstrName)
                     If cmdSql.ExecuteNonQuery() > 0 Then Exit Sub
                 End Using
             End If
             If Not mdbData.Connection.HasTable(vstrName) Then Throw New ArgumentException("Elemento non trovato nell'insieme: " & vstrName)
-            Using cmdSql = mdbData.Command("DROP TABLE [" & vstrName & "]")
+            Using cmdSql = mdbData.Connection.Command("DROP TABLE [" & vstrName & "]")
                 cmdSql.ExecuteNonQuery()
             End Using
         End Sub
@@ -105,16 +96,15 @@ Namespace Global.Microsoft.Office.Interop.Access.Dao
         ''' </summary>
         Public Sub Append(ByVal vobjTable As TableDef)
             Dim strFile = OleDbConnection.LinkedFile(vobjTable.Connect)
-            If Not IO.File.Exists(strFile) Then Throw New IO.FileNotFoundException("File non trovato: " & strFile, strFile)
             Using conSource As New OleDbConnection("Data Source=" & strFile)
                 conSource.Open()
                 If Not conSource.HasTable(vobjTable.SourceTableName) Then Throw New ArgumentException("Tabella non trovata: " & vobjTable.SourceTableName & " in " & strFile)
             End Using
-            Using cmdSql = mdbData.Command("CREATE TABLE IF NOT EXISTS " & OleDbConnection.LINKS_TABLE & " (Name TEXT PRIMARY KEY COLLATE NOCASE, ForeignName TEXT, Connect TEXT)")
+            Using cmdSql = mdbData.Connection.Command("CREATE TABLE IF NOT EXISTS " & OleDbConnection.LINKS_TABLE & " (Name TEXT PRIMARY KEY COLLATE NOCASE, ForeignName TEXT, Connect TEXT)")
                 cmdSql.ExecuteNonQuery()
             End Using
             If mdbData.Connection.HasTable(vobjTable.Name) Then Throw New ArgumentException("L'oggetto esiste già: " & vobjTable.Name)
-            Using cmdSql = mdbData.Command("INSERT INTO " & OleDbConnection.LINKS_TABLE & " (Name, ForeignName, Connect) VALUES (@p0, @p1, @p2)", vobjTable.Name, vobjTable.SourceTableName, vobjTable.Connect)
+            Using cmdSql = mdbData.Connection.Command("INSERT INTO " & OleDbConnection.LINKS_TABLE & " (Name, ForeignName, Connect) VALUES (@p0, @p1, @p2)", vobjTable.Name, vobjTable.SourceTableName, vobjTable.Connect)
                 cmdSql.ExecuteNonQuery()
             End Using
         End Sub
@@ -153,7 +143,7 @@ Namespace Global.Microsoft.Office.Interop.Access.Dao
 
         Default Public ReadOnly Property Item(ByVal vstrName As String) As Field
             Get
-                Using cmdSql = mtdfTable.Database.Command("SELECT COUNT(*) FROM pragma_table_info(@p0) WHERE name = @p1 COLLATE NOCASE", mtdfTable.Name, vstrName)
+                Using cmdSql = mtdfTable.Database.Connection.Command("SELECT COUNT(*) FROM pragma_table_info(@p0) WHERE name = @p1 COLLATE NOCASE", mtdfTable.Name, vstrName)
                     If CInt(cmdSql.ExecuteScalar()) = 0 Then Throw New ArgumentException("Elemento non trovato nell'insieme: " & vstrName)
                 End Using
                 Return New Field With {.Name = vstrName}
@@ -174,7 +164,7 @@ Namespace Global.Microsoft.Office.Interop.Access.Dao
             End Select
             If vobjField.DefaultValue IsNot Nothing Then strType &= " DEFAULT " & Convert.ToString(vobjField.DefaultValue, CultureInfo.InvariantCulture)
             If vobjField.Required Then strType &= " NOT NULL"
-            Using cmdSql = mtdfTable.Database.Command("ALTER TABLE [" & mtdfTable.Name & "] ADD COLUMN [" & vobjField.Name & "] " & strType)
+            Using cmdSql = mtdfTable.Database.Connection.Command("ALTER TABLE [" & mtdfTable.Name & "] ADD COLUMN [" & vobjField.Name & "] " & strType)
                 cmdSql.ExecuteNonQuery()
             End Using
         End Sub

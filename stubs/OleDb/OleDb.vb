@@ -132,9 +132,19 @@ Namespace Global.System.Data.OleDb
         Private ReadOnly mlstAttached As New List(Of KeyValuePair(Of String, String))
         Private mintAliases As Integer
 
+        ''' <summary>
+        ''' A statement on the SQLite file with its values as parameters @p0, @p1, ...
+        ''' </summary>
+        Friend Function Command(ByVal vstrSql As String, ByVal ParamArray aobjValues() As Object) As SqliteCommand
+            Dim cmdSql As New SqliteCommand(vstrSql, Sqlite)
+            For intI = 0 To aobjValues.Length - 1
+                cmdSql.Parameters.AddWithValue("@p" & intI, aobjValues(intI))
+            Next
+            Return cmdSql
+        End Function
+
         Friend Function HasTable(ByVal vstrName As String) As Boolean
-            Using cmdSql As New SqliteCommand("SELECT COUNT(*) FROM sqlite_master WHERE type = 'table' AND name = @n COLLATE NOCASE", Sqlite)
-                cmdSql.Parameters.AddWithValue("@n", vstrName)
+            Using cmdSql = Command("SELECT COUNT(*) FROM sqlite_master WHERE type = 'table' AND name = @p0 COLLATE NOCASE", vstrName)
                 Return CInt(cmdSql.ExecuteScalar()) > 0
             End Using
         End Function
@@ -154,7 +164,7 @@ Namespace Global.System.Data.OleDb
         Friend Function ResolveLinks(ByVal vstrSql As String) As String
             If Not HasTable(LINKS_TABLE) Then Return vstrSql
             Dim dicLinks As New Dictionary(Of String, String())(StringComparer.OrdinalIgnoreCase)
-            Using cmdSql As New SqliteCommand("SELECT Name, ForeignName, Connect FROM " & LINKS_TABLE, Sqlite)
+            Using cmdSql = Command("SELECT Name, ForeignName, Connect FROM " & LINKS_TABLE)
                 Using rdLinks = cmdSql.ExecuteReader()
                     While rdLinks.Read()
                         dicLinks(rdLinks.GetString(0)) = {rdLinks.GetString(1), LinkedFile(rdLinks.GetString(2))}
@@ -189,7 +199,7 @@ Namespace Global.System.Data.OleDb
                 If mlstAttached.Count < 10 Then Exit For
                 If vlstNeeded.Exists(Function(f) Path.GetFullPath(f) = mlstAttached(intI).Key) Then Continue For
                 Try
-                    Using cmdSql As New SqliteCommand("DETACH DATABASE " & mlstAttached(intI).Value, Sqlite)
+                    Using cmdSql = Command("DETACH DATABASE " & mlstAttached(intI).Value)
                         cmdSql.ExecuteNonQuery()
                     End Using
                     mlstAttached.RemoveAt(intI)
@@ -199,8 +209,7 @@ Namespace Global.System.Data.OleDb
             Next
             mintAliases += 1
             Dim strAlias = "lnk" & mintAliases
-            Using cmdSql As New SqliteCommand("ATTACH DATABASE @f AS " & strAlias, Sqlite)
-                cmdSql.Parameters.AddWithValue("@f", strKey)
+            Using cmdSql = Command("ATTACH DATABASE @p0 AS " & strAlias, strKey)
                 cmdSql.ExecuteNonQuery()
             End Using
             mlstAttached.Add(New KeyValuePair(Of String, String)(strKey, strAlias))
@@ -214,8 +223,7 @@ Namespace Global.System.Data.OleDb
         Friend Sub RebuildTable(ByVal vstrTable As String, ByVal vfnDefinition As Func(Of List(Of String), List(Of String)))
             Dim strCreate As String = Nothing
             Dim lstIndexes As New List(Of String)
-            Using cmdSql As New SqliteCommand("SELECT type, sql FROM sqlite_master WHERE tbl_name = @n COLLATE NOCASE AND sql IS NOT NULL", Sqlite)
-                cmdSql.Parameters.AddWithValue("@n", vstrTable)
+            Using cmdSql = Command("SELECT type, sql FROM sqlite_master WHERE tbl_name = @p0 COLLATE NOCASE AND sql IS NOT NULL", vstrTable)
                 Using rdSchema = cmdSql.ExecuteReader()
                     While rdSchema.Read()
                         If rdSchema.GetString(0) = "table" Then strCreate = rdSchema.GetString(1) Else lstIndexes.Add(rdSchema.GetString(1))
