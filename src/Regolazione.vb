@@ -418,7 +418,7 @@ Imports System.ComponentModel
         While True
             ' Progress goes from 20 on the first pass to 70 on pass 1000.
             robjBckWrk.ReportProgress(CInt(20 + prgK / 20), "Iterazione n. " & prgK)
-            cGpr += dblGpr
+            cGpr = dblGpr
             ' KvScelto is 1000 times the curve Kv, so this division brings the summed flow back to
             ' the curve's scale.
             cGpr = cGpr / 1000
@@ -510,7 +510,7 @@ Imports System.ComponentModel
         robjBckWrk.ReportProgress(90, "Termine preregolazione. Attendere ...")
         If strRetVal.Length > 0 Then
             Return strRetVal
-        ElseIf prgK > 1000 Then
+        ElseIf prgK > 999 Then
             Return "x" & Math.Abs(dblOld - cGpr).ToString("E")
         Else
             Return ""

@@ -71,6 +71,7 @@ Partial Public Class frmMain
             If IsKey(objReader, "MaggValvola") = True Then .MaggValvola = NullDef(objReader("MaggValvola"), 0)
             If IsKey(objReader, "CoeffC_UNI10200") = True Then .CoeffC_UNI10200 = NullDef(objReader("CoeffC_UNI10200"), 0)
             If IsKey(objReader, "DeltaT") = True Then .DeltaT = NullDef(objReader("DeltaT"), 0)
+            If IsKey(objReader, "EditPotenzaRadiatore") = True Then .EditPotenzaRadiatore = NullDef(objReader("EditPotenzaRadiatore"), False)
             If IsKey(objReader, "PotenzaRadiatore") = True Then .PotenzaRadiatore = NullDef(objReader("PotenzaRadiatore"), 0)
 
             ' This value is kept as stored rather than shifted, and anything below -1 becomes -1,
@@ -106,7 +107,6 @@ Partial Public Class frmMain
             .InstallazioneTestinaSulLatoValvola = NullDef(objReader("InstallazioneTestinaSulLatoValvola"), False)
             .InstallazioneTestinaSuPareteAdiacente = NullDef(objReader("InstallazioneTestinaSuPareteAdiacente"), False)
 
-            If IsKey(objReader, "EditPotenzaRadiatore") = True Then .EditPotenzaRadiatore = NullDef(objReader("EditPotenzaRadiatore"), False)
             If IsKey(objReader, "BloccoUnico") = True Then .BloccoUnico = NullDef(objReader("BloccoUnico"), False)
             If IsKey(objReader, "MontanteVista") = True Then .MontanteVista = NullDef(objReader("MontanteVista"), False)
 

@@ -126,7 +126,10 @@ Partial Public Class frmMain
             .DataRilievo = CDate(NullDef(objReader("DataRilievo"), Now()))
             .InserimentoManuale = NullDef(objReader("InserimentoManuale"), False)
             .PotenzaInstallata = NullDef(objReader("PotenzaInstallata"), 0)
-            ' The column name ends in "Raffr" while the property ends in "Raff".
+            ' The column name ends in "Raffr" while the property ends in "Raff". Cooling is enabled
+            ' first, since the power is ignored while it is disabled. Null or 0 gives False, and
+            ' any other value gives True.
+            .EnableRaffr = (NullDef(objReader("PotenzaInstallataRaffr"), 0) <> 0)
             .PotenzaInstallataRaff = NullDef(objReader("PotenzaInstallataRaffr"), 0)
 
             ' Same rule as the zone description: without the column, the zone number is left
@@ -159,9 +162,6 @@ Partial Public Class frmMain
             End Select
 
             .UsoCollettivo = NullDef(objReader("UsoCollettivo"), False)
-            ' Must stay after the cooling power is read. Null or 0 gives False, and any other
-            ' value gives True.
-            .EnableRaffr = (.PotenzaInstallataRaff <> 0)
 
         End With
 

@@ -26,7 +26,8 @@ Public Class EC710Tests
 
     <Fact>
     Public Sub ConvertsTheJobWithItsBuildingsApartmentsRadiatorsAndCurves()
-        Dim objXml = Converti()
+        Dim objXml = Converti("UPDATE Appartamenti SET PotenzaInstallataRaffr = 1800 WHERE NumeroEdificio = 2",
+                              "UPDATE Radiatori SET EditPotenzaRadiatore = 1, PotenzaRadiatore = 1234 WHERE NumeroEdificio = 2")
         Assert.Equal("NomeStudio L", objXml.Element("NomeStudio").Value)
         Assert.Equal("NomeCommittente L", objXml.Element("NomeCommittente").Value)
         Assert.Equal("Ute", objXml.Element("TipoV").Value)
@@ -34,6 +35,9 @@ Public Class EC710Tests
         Dim lstEdifici = objXml.Element("Edifici").Elements("Edificio").ToList()
         Assert.Equal({"Descrizione E1", "Descrizione E2"}, lstEdifici.Select(Function(e) e.Element("Descrizione").Value).ToArray())
         Assert.Equal({2, 1}, lstEdifici.Select(Function(e) e.Descendants("Appartamento").Count()).ToArray())
+        ' A cooling power enables cooling; without one it stays off.
+        Assert.Equal({"false", "false", "true"}, Valori(objXml, "EnableRaffr"))
+        Assert.Equal({"0", "0", "1800"}, Valori(objXml, "PotenzaInstallataRaff"))
         Dim lstRadiatori = objXml.Descendants("Radiatore").ToList()
         Assert.Equal({"Descrizione 111", "Descrizione 112", "Descrizione 121", "Descrizione 211"}, lstRadiatori.Select(Function(r) r.Element("Descrizione").Value).ToArray())
         Assert.All(lstRadiatori, Sub(r) Assert.Equal({"1", "2", "3,5"}, Valori(r.Element("Curve"), "Posizione")))
@@ -43,6 +47,9 @@ Public Class EC710Tests
         Assert.Equal("V1", objRad.Element("Valvola").Element("Codice").Value)
         ' Stored codes are 1-based: 2 is EN 442.
         Assert.Equal("UNI_EN_442", objRad.Element("TipoCalcolo").Value)
+        ' A power typed in replaces the computed one.
+        Assert.Equal("false", objRad.Element("EditPotenzaRadiatore").Value)
+        Assert.Equal({"true", "1234"}, {lstRadiatori(3).Element("EditPotenzaRadiatore").Value, lstRadiatori(3).Element("PotenzaRadiatore").Value})
     End Sub
 
     <Fact>

@@ -85,6 +85,8 @@ Public Class ModelTests
         End With
         Dim objWorker As New BackgroundWorker With {.WorkerReportsProgress = True}
         Assert.Equal("", objM.Regolazione.CalcoloQrad(objWorker))
+        ' Settled, the flow is the radiators' flows added up, on the curve's scale.
+        Assert.Equal(objM.Radiatori().Sum(Function(r) r.Portata) / 1000, objM.Regolazione.cGpr, 6)
         Return objM
     End Function
 
@@ -102,6 +104,18 @@ Public Class ModelTests
             Assert.Equal(Math.Round(1 + (objR.KvRich / 1000 - 0.02) / 0.03, 1).ToString(), objR.Posiz)
             Assert.Equal(objR.KvRich, objR.KvScelto, 6)
         Next
+    End Sub
+
+    <Fact>
+    Public Sub APresettingThatNeverSettlesSaysSo()
+        ' One radiator whose pick flips between two positions on every pass.
+        Dim objE = NuovoLavoro().Edifici(0)
+        Dim objR = objE.Radiatori()(0)
+        objR.Curve.Clear()
+        objR.Curve.Add(New RadCurva("1", 0.06))
+        objR.Curve.Add(New RadCurva("2", 0.12))
+        objE.Regolazione.DTpror = 20
+        Assert.StartsWith("x", objE.Regolazione.CalcoloQrad(New BackgroundWorker With {.WorkerReportsProgress = True}))
     End Sub
 
     <Fact>
