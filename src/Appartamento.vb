@@ -157,6 +157,19 @@ Imports EdilLib
       NotifyPropertyChanged("DataRilievo")
     End Set
   End Property
+  Public Property InserimentoManuale As Boolean
+    Get
+      Return mblnInserimentoManuale
+    End Get
+    Set(ByVal value As Boolean)
+      If mblnInserimentoManuale = value Then Exit Property
+
+      mblnInserimentoManuale = value
+      SetModified()
+
+      NotifyPropertyChanged("InserimentoManuale")
+    End Set
+  End Property
   Public Property PotenzaInstallata As Integer
     Get
       ' In manual mode the typed value is returned. Otherwise the value is the sum of the
@@ -178,19 +191,6 @@ Imports EdilLib
       SetModified()
 
       NotifyPropertyChanged("PotenzaInstallata")
-    End Set
-  End Property
-  Public Property InserimentoManuale As Boolean
-    Get
-      Return mblnInserimentoManuale
-    End Get
-    Set(ByVal value As Boolean)
-      If mblnInserimentoManuale = value Then Exit Property
-
-      mblnInserimentoManuale = value
-      SetModified()
-
-      NotifyPropertyChanged("InserimentoManuale")
     End Set
   End Property
     Public Property EnableRaffr As Boolean

@@ -201,7 +201,7 @@ Public Class DataModel
         If blnRes = False Then
             ' This is a modal dialog shown from the data model, so any code that sets ContDiretti
             ' or Ripartitori can block on it.
-            If MsgBox("Attenzione: alcuni appartamenti utilizzano dispositivi diversi da quelli selezionati. Applicando questa modifica sarà necessario modificare le impostazioni di questi appartamenti. Si vuole continuare ugualmente?", MsgBoxStyle.Question + MsgBoxStyle.Critical + MsgBoxStyle.YesNo, My.Application.Info.Title) = MsgBoxResult.No Then Return False
+            If MsgBox("Attenzione: alcuni appartamenti utilizzano dispositivi diversi da quelli selezionati. Applicando questa modifica sarà necessario modificare le impostazioni di questi appartamenti. Si vuole continuare ugualmente?", MsgBoxStyle.Question + MsgBoxStyle.YesNo, My.Application.Info.Title) = MsgBoxResult.No Then Return False
         End If
         Return True
     End Function

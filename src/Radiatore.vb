@@ -615,6 +615,7 @@ Public Class Radiatore
         Get
             'Immagine del RAD
             Dim objImg As Bitmap = TipoUNI10200Img(vintCod)
+            If objImg Is Nothing Then Return ""
             Dim objEcRTF As New EcRTF
             Return objEcRTF.RtfPicturePNG(objImg, objImg.Width / 2, objImg.Height / 2)
         End Get
@@ -762,22 +763,23 @@ Public Class Radiatore
     <XmlIgnore()>
     Public ReadOnly Property RadImgRtf() As String
         Get
-            Dim objRadIMG As Bitmap = RadIMG()
-            If objRadIMG Is Nothing Then
-                Return ""
-            Else
-                Dim objEcRTF As New EcRTF
-                ' Embedded at a quarter of the pixel size; for example 800x600 becomes 200x150.
-                Return objEcRTF.RtfPicturePNG(objRadIMG, objRadIMG.Width / 4, objRadIMG.Height / 4)
-            End If
+            Using objRadIMG As Bitmap = RadIMG()
+                If objRadIMG Is Nothing Then
+                    Return ""
+                Else
+                    Dim objEcRTF As New EcRTF
+                    ' Embedded at a quarter of the pixel size; for example 800x600 becomes 200x150.
+                    Return objEcRTF.RtfPicturePNG(objRadIMG, objRadIMG.Width / 4, objRadIMG.Height / 4)
+                End If
+            End Using
         End Get
     End Property
     Public Function RadIMG() As Bitmap
-        ' Each call decodes the stored bytes into a new Bitmap.
+        ' Each call decodes the stored bytes into a new Bitmap. The Bitmap reads its stream for as
+        ' long as it lives, so the stream is left open.
         If Me.RadImmagine Is Nothing Then Return Nothing
         Dim memImmagineCorrente As MemoryStream = New MemoryStream(Me.RadImmagine)
         Dim objImgCorrente As Bitmap = New Bitmap(memImmagineCorrente)
-        memImmagineCorrente.Close()
         memImmagineCorrente = Nothing
         'Return Value
         RadIMG = objImgCorrente
@@ -1107,6 +1109,19 @@ Public Class Radiatore
             End If
         End Set
     End Property
+    Public Property EditK() As Boolean
+        Get
+            Return mblnEditK
+        End Get
+        Set(ByVal Value As Boolean)
+            If mblnEditK <> Value Then
+                mblnEditK = Value
+                SetModified()
+                Me.NotifyPropertyChanged("EditK")
+                Me.NotifyPropertyChanged("K")
+            End If
+        End Set
+    End Property
     Public Property K() As Double
         Get
             If Me.EditK Then
@@ -1141,19 +1156,6 @@ Public Class Radiatore
                 mblnK_Tamb16C = Value
                 Me.SetModified()
                 Me.NotifyPropertyChanged("K_Tamb16C")
-                Me.NotifyPropertyChanged("K")
-            End If
-        End Set
-    End Property
-    Public Property EditK() As Boolean
-        Get
-            Return mblnEditK
-        End Get
-        Set(ByVal Value As Boolean)
-            If mblnEditK <> Value Then
-                mblnEditK = Value
-                SetModified()
-                Me.NotifyPropertyChanged("EditK")
                 Me.NotifyPropertyChanged("K")
             End If
         End Set
@@ -1357,6 +1359,7 @@ Public Class Radiatore
     Public ReadOnly Property PosizioneContatoreIMG2Rtf() As String
         Get
             Dim objImg As Bitmap = PosizioneContatoreIMG
+            If objImg Is Nothing Then Return ""
             Dim objEcRTF As New EcRTF
             Return objEcRTF.RtfPicturePNG(objImg, objImg.Width, objImg.Height)
         End Get
@@ -1365,6 +1368,7 @@ Public Class Radiatore
     Public ReadOnly Property PosizioneTestinaIMG2Rtf() As String
         Get
             Dim objImg As Bitmap = Nothing
+            If objImg Is Nothing Then Return ""
             Dim objEcRTF As New EcRTF
             Return objEcRTF.RtfPicturePNG(objImg, objImg.Width, objImg.Height)
         End Get

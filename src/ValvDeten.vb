@@ -221,7 +221,7 @@ Public Class ValvDeten
                         Case eDiamTubo.INCH_3_8    '   0.2431976    4.54%      28.33
                             dblPERC_OUT = 28
                         Case eDiamTubo.INCH_1_2    '   0.1184371    3.45%      34.49
-                            dblPERC_OUT = 35
+                            dblPERC_OUT = 34
                         Case eDiamTubo.INCH_3_4    '   0.0376187    2.49%      43.52
                             dblPERC_OUT = 44
                         Case eDiamTubo.INCH_1_1      '   0.0093519    1.52%      55.18
@@ -246,7 +246,7 @@ Public Class ValvDeten
             End Select
 
             ' Dividing by 1000 reads the length as millimetres against a per-metre figure; for
-            ' example, 1/2" iron at 35 over 1500 gives 52.5, which Math.Round takes to 52
+            ' example, 1/2" iron at 34 over 1250 gives 42.5, which Math.Round takes to 42
             ' (midpoint to even). The product is Integer by Integer, so an extremely long length
             ' overflows before the division.
             Return CInt(Math.Round(dblPERC_OUT * LunghezzaTubo / 1000))

@@ -76,23 +76,23 @@ Partial Public Class frmMain
 
             ' This value is kept as stored rather than shifted, and anything below -1 becomes -1,
             ' so 5 stays 5 and -3 becomes -1.
-            .TipologiaRadiatoreUNI10200 = Math.Max(-1, CInt(NullDef(objReader("TipologiaRadiatoreUNI10200"), "")))
+            .TipologiaRadiatoreUNI10200 = Math.Max(-1, CInt(NullDef(objReader("TipologiaRadiatoreUNI10200"), 0)))
             ' Source codes are 1-based and target values 0-based, so a stored 3 becomes 2 and both
             ' 0 and 1 become 0. The same rule holds for the fields below.
-            .TipoCalcolo = Math.Max(CInt(NullDef(objReader("TipoCalcolo"), "")) - 1, 0)
+            .TipoCalcolo = Math.Max(CInt(NullDef(objReader("TipoCalcolo"), 0)) - 1, 0)
 
-            .Valvola.Posizione = Math.Max(CInt(NullDef(objReader("PosizioneValvola"), "")) - 1, 0)
-            .Valvola.Tipologia = Math.Max(CInt(NullDef(objReader("TipologiaValvola"), "")) - 1, 0)
-            .Valvola.MaterialeTubo = Math.Max(CInt(NullDef(objReader("MaterialeTuboValvola"), "")) - 1, 0)
+            .Valvola.Posizione = Math.Max(CInt(NullDef(objReader("PosizioneValvola"), 0)) - 1, 0)
+            .Valvola.Tipologia = Math.Max(CInt(NullDef(objReader("TipologiaValvola"), 0)) - 1, 0)
+            .Valvola.MaterialeTubo = Math.Max(CInt(NullDef(objReader("MaterialeTuboValvola"), 0)) - 1, 0)
 
-            .Detentore.Posizione = Math.Max(CInt(NullDef(objReader("PosizioneDetentore"), "")) - 1, 0)
-            .Detentore.Tipologia = Math.Max(CInt(NullDef(objReader("TipologiaDetentore"), "")) - 1, 0)
-            .Detentore.MaterialeTubo = Math.Max(CInt(NullDef(objReader("MaterialeTuboDetentore"), "")) - 1, 0)
+            .Detentore.Posizione = Math.Max(CInt(NullDef(objReader("PosizioneDetentore"), 0)) - 1, 0)
+            .Detentore.Tipologia = Math.Max(CInt(NullDef(objReader("TipologiaDetentore"), 0)) - 1, 0)
+            .Detentore.MaterialeTubo = Math.Max(CInt(NullDef(objReader("MaterialeTuboDetentore"), 0)) - 1, 0)
 
-            .TipoLettura = Math.Max(CInt(NullDef(objReader("TipoLettura"), "")) - 1, 0)
-            .TipoInstallazione = Math.Max(CInt(NullDef(objReader("TipoInstallazione"), "")) - 1, 0)
-            .PareteInstallazione = Math.Max(CInt(NullDef(objReader("PareteInstallazione"), "")) - 1, 0)
-            .PosizioneInstallazione = Math.Max(CInt(NullDef(objReader("PosizioneInstallazione"), "")) - 1, 0)
+            .TipoLettura = Math.Max(CInt(NullDef(objReader("TipoLettura"), 0)) - 1, 0)
+            .TipoInstallazione = Math.Max(CInt(NullDef(objReader("TipoInstallazione"), 0)) - 1, 0)
+            .PareteInstallazione = Math.Max(CInt(NullDef(objReader("PareteInstallazione"), 0)) - 1, 0)
+            .PosizioneInstallazione = Math.Max(CInt(NullDef(objReader("PosizioneInstallazione"), 0)) - 1, 0)
 
             ' This must follow the MaterialeTubo assignments above, because the diameter code is
             ' read against the already converted material.

@@ -212,6 +212,7 @@ Partial Public Class frmMain
 
             Catch ex As Exception
                 Valvano.EcDataObj.EcObjClose(rs)
+                Valvano.EcDataObj.EcObjClose(cn)
                 Throw ex
             End Try
 
@@ -346,6 +347,7 @@ Partial Public Class frmMain
 
             Catch ex As Exception
                 Valvano.EcDataObj.EcObjClose(rs)
+                Valvano.EcDataObj.EcObjClose(cn)
                 Throw ex
             End Try
 
@@ -426,6 +428,7 @@ Partial Public Class frmMain
 
             Catch ex As Exception
                 Valvano.EcDataObj.EcObjClose(rs)
+                Valvano.EcDataObj.EcObjClose(cn)
                 Throw ex
             End Try
 

@@ -405,6 +405,7 @@ Partial Public Class frmMain
                         dbaDatabase.Close()
                     End If
                 Catch exc As Exception
+                    If dbaDatabase IsNot Nothing Then dbaDatabase.Close()
                     AggiornaLinks = False
                 End Try
             Else

@@ -435,34 +435,45 @@ Partial Public Class frmMain
 
     ''' <summary>
     ''' Adds LuogoIscrAlboArtigiani and NumIscrAlboArtigiani to PAGINE2900 and TelefonoCell to
-    ''' DATI2901, then sets 2.14. Any error ends the step with False.
+    ''' DATI2901, then sets 2.14. Any error ends the step with False. A field that a select can
+    ''' already read is not added again.
     ''' </summary>
     Private Function AggiornaDBUtenteAccess2_13to2_14(vobjCnn As OleDb.OleDbConnection) As Boolean
 
         Dim strSql As String
         Dim strErr As String = ""
+        Dim rs As Data.Common.DbDataReader = Nothing
 
         'Applichiamo le modifiche al database US
         Try
 
             strSql = "ALTER TABLE PAGINE2900 ADD COLUMN LuogoIscrAlboArtigiani TEXT(200)"
 
-            strErr = eseguiComandoSQL(strSql, vobjCnn)
-            If strErr.Length > 0 Then Throw New Exception(strErr)
+            If EcForwardOnly(rs, "SELECT LuogoIscrAlboArtigiani FROM PAGINE2900 WHERE 1 = 0", vobjCnn, strErr) = eDataErr.ReadError Then
+                strErr = eseguiComandoSQL(strSql, vobjCnn)
+                If strErr.Length > 0 Then Throw New Exception(strErr)
+            End If
+            EcObjClose(rs)
 
             strSql = "ALTER TABLE PAGINE2900 ADD COLUMN NumIscrAlboArtigiani TEXT(100)"
 
-            strErr = eseguiComandoSQL(strSql, vobjCnn)
-            If strErr.Length > 0 Then Throw New Exception(strErr)
+            If EcForwardOnly(rs, "SELECT NumIscrAlboArtigiani FROM PAGINE2900 WHERE 1 = 0", vobjCnn, strErr) = eDataErr.ReadError Then
+                strErr = eseguiComandoSQL(strSql, vobjCnn)
+                If strErr.Length > 0 Then Throw New Exception(strErr)
+            End If
+            EcObjClose(rs)
 
             ' Unlike the two statements above, this one goes straight to EcSqlExec, without
             ' apriConnessione or AdjustSQL.
             strSql = "ALTER TABLE DATI2901 ADD COLUMN TelefonoCell TEXT(50)"
-            strErr = EcSqlExec(vobjCnn, strSql)
-            If strErr.Length > 0 Then Throw New Exception(strErr)
+            If EcForwardOnly(rs, "SELECT TelefonoCell FROM DATI2901 WHERE 1 = 0", vobjCnn, strErr) = eDataErr.ReadError Then
+                strErr = EcSqlExec(vobjCnn, strSql)
+                If strErr.Length > 0 Then Throw New Exception(strErr)
+            End If
+            EcObjClose(rs)
 
             ' The version is written last, so a failure in any earlier ALTER leaves 2.13 in place
-            ' and the next run repeats all three statements.
+            ' and the next run adds the fields that are still missing.
             strErr = eseguiComandoSQL("UPDATE Versione SET Versione = '2.14'", vobjCnn)
             If strErr.Length > 0 Then Throw New Exception(strErr)
 
@@ -476,12 +487,13 @@ Partial Public Class frmMain
 
     ''' <summary>
     ''' Every statement here throws on error, so the first failing ALTER ends the step with False
-    ''' and leaves 2.12 recorded.
+    ''' and leaves 2.12 recorded. A field that a select can already read is not added again.
     ''' </summary>
     Private Function AggiornaDBUtenteAccess2_12to2_13(vobjCnn As OleDb.OleDbConnection) As Boolean
 
         Dim strSql As String
         Dim strErr As String = ""
+        Dim rs As Data.Common.DbDataReader = Nothing
 
         'Applichiamo le modifiche al database US
         Try
@@ -489,23 +501,35 @@ Partial Public Class frmMain
             'enh #138 campo TipoDittaAltro per la pagina 1
             strSql = "ALTER TABLE PAGINE2900 ADD COLUMN TipoDittaAltro TEXT(100)"
 
-            strErr = EcSqlExec(vobjCnn, strSql)
-            If strErr.Length > 0 Then Throw New Exception(strErr)
+            If EcForwardOnly(rs, "SELECT TipoDittaAltro FROM PAGINE2900 WHERE 1 = 0", vobjCnn, strErr) = eDataErr.ReadError Then
+                strErr = EcSqlExec(vobjCnn, strSql)
+                If strErr.Length > 0 Then Throw New Exception(strErr)
+            End If
+            EcObjClose(rs)
 
             'enh #64 campo TipoAlbo & CodiceFiscale per la pagina 2
             strSql = "ALTER TABLE DATI2901 ADD COLUMN TipoAlbo INTEGER"
 
-            strErr = EcSqlExec(vobjCnn, strSql)
-            If strErr.Length > 0 Then Throw New Exception(strErr)
+            If EcForwardOnly(rs, "SELECT TipoAlbo FROM DATI2901 WHERE 1 = 0", vobjCnn, strErr) = eDataErr.ReadError Then
+                strErr = EcSqlExec(vobjCnn, strSql)
+                If strErr.Length > 0 Then Throw New Exception(strErr)
+            End If
+            EcObjClose(rs)
             strSql = "ALTER TABLE DATI2901 ADD COLUMN CodiceFiscale TEXT(20)"
 
-            strErr = EcSqlExec(vobjCnn, strSql)
-            If strErr.Length > 0 Then Throw New Exception(strErr)
+            If EcForwardOnly(rs, "SELECT CodiceFiscale FROM DATI2901 WHERE 1 = 0", vobjCnn, strErr) = eDataErr.ReadError Then
+                strErr = EcSqlExec(vobjCnn, strSql)
+                If strErr.Length > 0 Then Throw New Exception(strErr)
+            End If
+            EcObjClose(rs)
 
             'enh #159 campo Descrizione01 per le immagini della pagina Corsi
             strSql = "ALTER TABLE IMMAGINI2203 ADD COLUMN Descrizione01 TEXT(255)"
-            strErr = EcSqlExec(vobjCnn, strSql)
-            If strErr.Length > 0 Then Throw New Exception(strErr)
+            If EcForwardOnly(rs, "SELECT Descrizione01 FROM IMMAGINI2203 WHERE 1 = 0", vobjCnn, strErr) = eDataErr.ReadError Then
+                strErr = EcSqlExec(vobjCnn, strSql)
+                If strErr.Length > 0 Then Throw New Exception(strErr)
+            End If
+            EcObjClose(rs)
 
             strErr = eseguiComandoSQL("UPDATE Versione SET Versione = '2.13'", vobjCnn)
             If strErr.Length > 0 Then Throw New Exception(strErr)

@@ -134,8 +134,8 @@ Partial Public Class frmMain
 
             strFileName = ""
             ' With a second argument, that argument is an unpacked job folder converted in place.
-            ' DataModel.xml stays in the folder and Ec610.mdb is deleted. With no second argument,
-            ' the user picks a packed .E10 file.
+            ' DataModel.xml stays in the folder and Ec610.mdb is deleted once the conversion has
+            ' worked. With no second argument, the user picks a packed .E10 file.
             If My.Application.CommandLineArgs.Count < 2 Then
                 Dim objDlg As OpenFileDialog
 
@@ -182,8 +182,7 @@ Partial Public Class frmMain
 
                 strDataBase = My.Application.CommandLineArgs(1) & "\Ec610.mdb"
                 If File.Exists(strDataBase) = True Then
-                    EC710V2toV3(strDataBase)
-                    File.Delete(strDataBase)
+                    If EC710V2toV3(strDataBase) IsNot Nothing Then File.Delete(strDataBase)
                 End If
             End If
 
@@ -379,7 +378,7 @@ Partial Public Class frmMain
             .EnergiaPerUR = CDbl(EcBase.NullDef(objReader.Item("EnergiaPerUR"), 0))
             ' The value is editable only when a positive energy per unit was stored.
             .EditEnergiaPerUR = (.EnergiaPerUR > 0)
-            .ContabilizzazioneSeparata = CBool(EcBase.NullDef(objReader.Item("ContabilizzazioneSeparata"), ""))
+            .ContabilizzazioneSeparata = CBool(EcBase.NullDef(objReader.Item("ContabilizzazioneSeparata"), False))
             .UsoContatoreCentrale = CBool(EcBase.NullDef(objReader.Item("UsoContatoreCentrale"), False))
             ' 01 means direct meters only, 02 and 05 mean allocators only, 03 and 04 mean both.
             ' Any other code, including a null one, turns both off.

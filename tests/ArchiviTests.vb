@@ -132,6 +132,14 @@ Public Class ArchiviTests
             Assert.Equal({"2.14"}, Righe(Path.Combine(strDir, "ECLibrary.sdf"), "SELECT Versione FROM Versione"))
             Assert.Equal({"-1", "7"}, Righe(Path.Combine(strDir, "ECLibrary.sdf"), "SELECT Codice FROM DITTE0 ORDER BY Codice"))
         Next
+        ' A step that an earlier run left half done adds only the fields still missing.
+        strDir = Archivio("2.13")
+        Exec(Path.Combine(strDir, "USLibrary.data"), "CREATE TABLE PAGINE2900 (Pagina INTEGER PRIMARY KEY, LuogoIscrAlboArtigiani TEXT(200))")
+        Exec(Path.Combine(strDir, "ECLibrary.sdf"), "CREATE TABLE PAGINE2900 (Pagina integer PRIMARY KEY, LuogoIscrAlboArtigiani nvarchar(200)); CREATE TABLE DATI2901 (Codice integer PRIMARY KEY)")
+        Assert.Equal(0, RunMiroTro(strDir, 120, "ACE2SQLCE", strDir))
+        Assert.Equal({"2.14"}, Righe(Path.Combine(strDir, "ECDitte.dat"), "SELECT Versione FROM _DBInfo"))
+        Assert.Equal({"Pagina", "LuogoIscrAlboArtigiani", "TipoDittaAltro", "NumIscrAlboArtigiani"}, Righe(Path.Combine(strDir, "USLibrary.data"), "SELECT name FROM pragma_table_info('PAGINE2900')"))
+        Assert.Equal({"Pagina", "LuogoIscrAlboArtigiani", "NumIscrAlboArtigiani"}, Righe(Path.Combine(strDir, "ECLibrary.sdf"), "SELECT name FROM pragma_table_info('PAGINE2900')"))
         ' Without ECLibrary.sdf there is nothing to do, and no file is made.
         File.Delete(Path.Combine(strDir, "ECLibrary.sdf"))
         Assert.Equal(0, RunMiroTro(strDir, 120, "ACE2SQLCE", strDir))

@@ -63,10 +63,25 @@ Public Class EC710Tests
     <Fact>
     Public Sub ColumnsThatOlderFilesLackKeepTheirDefaults()
         Dim objXml = Converti("ALTER TABLE Radiatori DROP COLUMN CodiceValvola", "ALTER TABLE Radiatori DROP COLUMN MontanteConRipartitore",
-                              "ALTER TABLE Lavoro DROP COLUMN TipoV", "ALTER TABLE Appartamenti DROP COLUMN DescZonaEC700")
+                              "ALTER TABLE Lavoro DROP COLUMN TipoV", "ALTER TABLE Appartamenti DROP COLUMN DescZonaEC700",
+                              "UPDATE Lavoro SET ContabilizzazioneSeparata = NULL", "UPDATE Radiatori SET TipoCalcolo = NULL, MaterialeTuboValvola = NULL")
         Assert.All(objXml.Descendants("Radiatore"), Sub(r) Assert.Equal("", r.Element("Valvola").Element("Codice").Value))
         Assert.Equal("Nessuno", objXml.Element("TipoV").Value)
         Assert.All(Valori(objXml, "DescZonaEC700"), Sub(v) Assert.Equal("", v))
+        ' A null code or flag reads 0 or False.
+        Assert.Equal("false", objXml.Element("ContabilizzazioneSeparata").Value)
+        Assert.All(objXml.Descendants("Radiatore"), Sub(r) Assert.Equal("UNI_10200", r.Element("TipoCalcolo").Value))
+    End Sub
+
+    <Fact>
+    Public Sub AJobThatFailsToConvertIsKept()
+        Dim strDir = NewFolder()
+        Dim strMdb = Path.Combine(strDir, "Ec610.mdb")
+        ExecScript(strMdb, "Ec610.sql")
+        Exec(strMdb, "DROP TABLE Versione")
+        Assert.Equal(0, RunMiroTro(NewFolder(), 60, "710v2v3", strDir))
+        Assert.True(File.Exists(strMdb))
+        Assert.False(File.Exists(Path.Combine(strDir, "DataModel.xml")))
     End Sub
 
     <Fact>

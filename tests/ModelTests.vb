@@ -45,12 +45,12 @@ Public Class ModelTests
         objR.ProfonditaRadiatore = 100
         Assert.Equal(18000, objR.CoeffC_UNI10200)
         Assert.Equal(159, objR.PotenzaRadiatore)
-        ' 1/2" iron pipe, 1500 mm: 35 * 1.5 = 52.5, rounded to even.
+        ' 1/2" iron pipe, 1250 mm: 34 (34.49 rounded) * 1.25 = 42.5, rounded to even.
         objR.Valvola.MaterialeTubo = eMaterialeTubo.Ferro
         objR.Valvola.DiametroTubo = eDiamTubo.INCH_1_2
-        objR.Valvola.LunghezzaTubo = 1500
-        Assert.Equal(52, objR.Valvola.EmissioneTubo)
-        Assert.Equal(211, objR.PotenzaTotale)
+        objR.Valvola.LunghezzaTubo = 1250
+        Assert.Equal(42, objR.Valvola.EmissioneTubo)
+        Assert.Equal(201, objR.PotenzaTotale)
         ' EN 442: the rating at 60 K from the one at 50 K, and ten elements give about ten ratings.
         objR.TipoCalcolo = eTipoCalcPotenza.UNI_EN_442
         objR.QnUNI50 = 100
@@ -72,6 +72,23 @@ Public Class ModelTests
         Assert.False(objM.CalcoloPotInstallataRaff())
         Assert.True(objM.CalcoloNumeroCert())
         Assert.Equal({1, 2, 3}, objM.Appartamenti().Select(Function(a) CInt(a.NumeroCert)).ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub TypedInValuesSurviveTheSavedJob()
+        Dim objM = NuovoLavoro()
+        objM.TipoV = Valvano.EcDitte.eArcType.Ute
+        objM.Appartamenti()(0).InserimentoManuale = True
+        objM.Appartamenti()(0).PotenzaInstallata = 1500
+        objM.Radiatori()(0).EditK = True
+        objM.Radiatori()(0).K = 0.8
+        Dim strFile = Path.Combine(NewFolder(), "DataModel.xml")
+        Assert.True(Valvano.EcBase.XmlSaveToFile(objM, strFile, False, Nothing))
+        Using objStream = File.OpenRead(strFile)
+            objM = CType(New Xml.Serialization.XmlSerializer(GetType(DataModel)).Deserialize(objStream), DataModel)
+        End Using
+        Assert.Equal({1500, 1000, 1000}, objM.Appartamenti().Select(Function(a) a.PotenzaInstallata).ToArray())
+        Assert.Equal(0.8, objM.Radiatori()(0).K)
     End Sub
 
     Private Shared Function Preregola(ByVal intTipoImp As Byte) As DataModel
@@ -173,6 +190,8 @@ Public Class ModelTests
         Assert.Equal("Marca:   Alfa" & vbCr & "Serie:     S1" & vbCr & "Modello: 600", objR.DescrRadiatore)
         Assert.Equal("Alfa / S1 / 600", objR.DescrRadiatoreInRiga)
         Assert.Equal("", objR.RadImgRtf)
+        ' The type, meter and head pictures are not in this build: no picture, no failure.
+        Assert.Equal({"", "", ""}, {objR.TpRadUNI10200ImgRtf(1), objR.PosizioneContatoreIMG2Rtf, objR.PosizioneTestinaIMG2Rtf})
         Using objBmp As New Bitmap(40, 20), objStream As New MemoryStream
             objBmp.Save(objStream, ImageFormat.Png)
             objR.RadImmagine = objStream.ToArray()
