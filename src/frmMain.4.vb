@@ -339,6 +339,18 @@ Partial Public Class frmMain
     End Function
 
     ''' <summary>
+    ''' True when a select can read the field. The upgrade steps add a field only when it is
+    ''' missing, so a step that failed halfway can run again.
+    ''' </summary>
+    Friend Function EsisteCampo(ByVal vobjCnn As Data.Common.DbConnection, ByVal vstrTabella As String, ByVal vstrCampo As String) As Boolean
+        Dim rs As Data.Common.DbDataReader = Nothing
+        Dim strErr As String = ""
+        Dim blnEsiste As Boolean = EcForwardOnly(rs, "SELECT " & vstrCampo & " FROM " & vstrTabella & " WHERE 1 = 0", vobjCnn, strErr) <> eDataErr.ReadError
+        EcObjClose(rs)
+        Return blnEsiste
+    End Function
+
+    ''' <summary>
     ''' Nothing, DBNull and an empty string become 0. Other values go through implicit conversion,
     ''' so non-numeric text throws InvalidCastException.
     ''' </summary>
@@ -442,35 +454,31 @@ Partial Public Class frmMain
 
         Dim strSql As String
         Dim strErr As String = ""
-        Dim rs As Data.Common.DbDataReader = Nothing
 
         'Applichiamo le modifiche al database US
         Try
 
             strSql = "ALTER TABLE PAGINE2900 ADD COLUMN LuogoIscrAlboArtigiani TEXT(200)"
 
-            If EcForwardOnly(rs, "SELECT LuogoIscrAlboArtigiani FROM PAGINE2900 WHERE 1 = 0", vobjCnn, strErr) = eDataErr.ReadError Then
+            If Not EsisteCampo(vobjCnn, "PAGINE2900", "LuogoIscrAlboArtigiani") Then
                 strErr = eseguiComandoSQL(strSql, vobjCnn)
                 If strErr.Length > 0 Then Throw New Exception(strErr)
             End If
-            EcObjClose(rs)
 
             strSql = "ALTER TABLE PAGINE2900 ADD COLUMN NumIscrAlboArtigiani TEXT(100)"
 
-            If EcForwardOnly(rs, "SELECT NumIscrAlboArtigiani FROM PAGINE2900 WHERE 1 = 0", vobjCnn, strErr) = eDataErr.ReadError Then
+            If Not EsisteCampo(vobjCnn, "PAGINE2900", "NumIscrAlboArtigiani") Then
                 strErr = eseguiComandoSQL(strSql, vobjCnn)
                 If strErr.Length > 0 Then Throw New Exception(strErr)
             End If
-            EcObjClose(rs)
 
             ' Unlike the two statements above, this one goes straight to EcSqlExec, without
             ' apriConnessione or AdjustSQL.
             strSql = "ALTER TABLE DATI2901 ADD COLUMN TelefonoCell TEXT(50)"
-            If EcForwardOnly(rs, "SELECT TelefonoCell FROM DATI2901 WHERE 1 = 0", vobjCnn, strErr) = eDataErr.ReadError Then
+            If Not EsisteCampo(vobjCnn, "DATI2901", "TelefonoCell") Then
                 strErr = EcSqlExec(vobjCnn, strSql)
                 If strErr.Length > 0 Then Throw New Exception(strErr)
             End If
-            EcObjClose(rs)
 
             ' The version is written last, so a failure in any earlier ALTER leaves 2.13 in place
             ' and the next run adds the fields that are still missing.
@@ -493,7 +501,6 @@ Partial Public Class frmMain
 
         Dim strSql As String
         Dim strErr As String = ""
-        Dim rs As Data.Common.DbDataReader = Nothing
 
         'Applichiamo le modifiche al database US
         Try
@@ -501,35 +508,31 @@ Partial Public Class frmMain
             'enh #138 campo TipoDittaAltro per la pagina 1
             strSql = "ALTER TABLE PAGINE2900 ADD COLUMN TipoDittaAltro TEXT(100)"
 
-            If EcForwardOnly(rs, "SELECT TipoDittaAltro FROM PAGINE2900 WHERE 1 = 0", vobjCnn, strErr) = eDataErr.ReadError Then
+            If Not EsisteCampo(vobjCnn, "PAGINE2900", "TipoDittaAltro") Then
                 strErr = EcSqlExec(vobjCnn, strSql)
                 If strErr.Length > 0 Then Throw New Exception(strErr)
             End If
-            EcObjClose(rs)
 
             'enh #64 campo TipoAlbo & CodiceFiscale per la pagina 2
             strSql = "ALTER TABLE DATI2901 ADD COLUMN TipoAlbo INTEGER"
 
-            If EcForwardOnly(rs, "SELECT TipoAlbo FROM DATI2901 WHERE 1 = 0", vobjCnn, strErr) = eDataErr.ReadError Then
+            If Not EsisteCampo(vobjCnn, "DATI2901", "TipoAlbo") Then
                 strErr = EcSqlExec(vobjCnn, strSql)
                 If strErr.Length > 0 Then Throw New Exception(strErr)
             End If
-            EcObjClose(rs)
             strSql = "ALTER TABLE DATI2901 ADD COLUMN CodiceFiscale TEXT(20)"
 
-            If EcForwardOnly(rs, "SELECT CodiceFiscale FROM DATI2901 WHERE 1 = 0", vobjCnn, strErr) = eDataErr.ReadError Then
+            If Not EsisteCampo(vobjCnn, "DATI2901", "CodiceFiscale") Then
                 strErr = EcSqlExec(vobjCnn, strSql)
                 If strErr.Length > 0 Then Throw New Exception(strErr)
             End If
-            EcObjClose(rs)
 
             'enh #159 campo Descrizione01 per le immagini della pagina Corsi
             strSql = "ALTER TABLE IMMAGINI2203 ADD COLUMN Descrizione01 TEXT(255)"
-            If EcForwardOnly(rs, "SELECT Descrizione01 FROM IMMAGINI2203 WHERE 1 = 0", vobjCnn, strErr) = eDataErr.ReadError Then
+            If Not EsisteCampo(vobjCnn, "IMMAGINI2203", "Descrizione01") Then
                 strErr = EcSqlExec(vobjCnn, strSql)
                 If strErr.Length > 0 Then Throw New Exception(strErr)
             End If
-            EcObjClose(rs)
 
             strErr = eseguiComandoSQL("UPDATE Versione SET Versione = '2.13'", vobjCnn)
             If strErr.Length > 0 Then Throw New Exception(strErr)

@@ -432,34 +432,30 @@ Partial Public Class frmMain
     Private Function AggiornaDBUtenteSqlCe2_13to2_14(ByVal vobjCnn As DbConnection) As Boolean
         Dim cmdSQL As String
         Dim strMsg As String = ""
-        Dim rs As DbDataReader = Nothing
 
         Try
             ' Aggiunge campo a tabella PAGINE2900 (DB Ditte)
             cmdSQL = "ALTER TABLE PAGINE2900 ADD COLUMN LuogoIscrAlboArtigiani nvarchar(200) NULL"
-            If Valvano.EcDataObj.EcForwardOnly(rs, "SELECT LuogoIscrAlboArtigiani FROM PAGINE2900 WHERE 1 = 0", vobjCnn, strMsg) = Valvano.EcDataObj.eDataErr.ReadError Then
+            If Not EsisteCampo(vobjCnn, "PAGINE2900", "LuogoIscrAlboArtigiani") Then
                 strMsg = eseguiComandoSQL(cmdSQL, vobjCnn)
                 ' eseguiComandoSQL reports failure as a non-empty message. Throwing here sends every
                 ' failure to the single Catch, which returns False.
                 If (strMsg.Length > 0) Then Throw New Exception(strMsg)
             End If
-            Valvano.EcDataObj.EcObjClose(rs)
 
             ' Aggiunge campo a tabella PAGINE2900 (DB Ditte)
             cmdSQL = "ALTER TABLE PAGINE2900 ADD COLUMN NumIscrAlboArtigiani nvarchar(100) NULL"
-            If Valvano.EcDataObj.EcForwardOnly(rs, "SELECT NumIscrAlboArtigiani FROM PAGINE2900 WHERE 1 = 0", vobjCnn, strMsg) = Valvano.EcDataObj.eDataErr.ReadError Then
+            If Not EsisteCampo(vobjCnn, "PAGINE2900", "NumIscrAlboArtigiani") Then
                 strMsg = eseguiComandoSQL(cmdSQL, vobjCnn)
                 If (strMsg.Length > 0) Then Throw New Exception(strMsg)
             End If
-            Valvano.EcDataObj.EcObjClose(rs)
 
             ' Aggiunge campo a tabella DATI2901 (DB Ditte)
             cmdSQL = "ALTER TABLE DATI2901 ADD COLUMN TelefonoCell nvarchar(50) NULL"
-            If Valvano.EcDataObj.EcForwardOnly(rs, "SELECT TelefonoCell FROM DATI2901 WHERE 1 = 0", vobjCnn, strMsg) = Valvano.EcDataObj.eDataErr.ReadError Then
+            If Not EsisteCampo(vobjCnn, "DATI2901", "TelefonoCell") Then
                 strMsg = eseguiComandoSQL(cmdSQL, vobjCnn)
                 If (strMsg.Length > 0) Then Throw New Exception(strMsg)
             End If
-            Valvano.EcDataObj.EcObjClose(rs)
 
             ' Aggiorna versione
             strMsg = eseguiComandoSQL("UPDATE Versione SET Versione = '2.14'", vobjCnn)
@@ -481,40 +477,35 @@ Partial Public Class frmMain
     Private Function AggiornaDBUtenteSqlCe2_12to2_13(ByVal vobjCnn As DbConnection) As Boolean
         Dim cmdSQL As String
         Dim strMsg As String = ""
-        Dim rs As DbDataReader = Nothing
 
         Try
             ' Aggiunge campo a tabella PAGINE2900 (DB Ditte)
             cmdSQL = "ALTER TABLE PAGINE2900 ADD COLUMN TipoDittaAltro nvarchar(100) NULL"
-            If Valvano.EcDataObj.EcForwardOnly(rs, "SELECT TipoDittaAltro FROM PAGINE2900 WHERE 1 = 0", vobjCnn, strMsg) = Valvano.EcDataObj.eDataErr.ReadError Then
+            If Not EsisteCampo(vobjCnn, "PAGINE2900", "TipoDittaAltro") Then
                 strMsg = eseguiComandoSQL(cmdSQL, vobjCnn)
                 If (strMsg.Length > 0) Then Throw New Exception(strMsg)
             End If
-            Valvano.EcDataObj.EcObjClose(rs)
 
             ' Aggiunge campo a tabella DATI2901 (DB Ditte)
             cmdSQL = "ALTER TABLE DATI2901 ADD COLUMN TipoAlbo integer NULL"
-            If Valvano.EcDataObj.EcForwardOnly(rs, "SELECT TipoAlbo FROM DATI2901 WHERE 1 = 0", vobjCnn, strMsg) = Valvano.EcDataObj.eDataErr.ReadError Then
+            If Not EsisteCampo(vobjCnn, "DATI2901", "TipoAlbo") Then
                 strMsg = eseguiComandoSQL(cmdSQL, vobjCnn)
                 If (strMsg.Length > 0) Then Throw New Exception(strMsg)
             End If
-            Valvano.EcDataObj.EcObjClose(rs)
 
             ' Aggiunge campo a tabella DATI2901 (DB Ditte)
             cmdSQL = "ALTER TABLE DATI2901 ADD COLUMN CodiceFiscale nvarchar(20) NULL"
-            If Valvano.EcDataObj.EcForwardOnly(rs, "SELECT CodiceFiscale FROM DATI2901 WHERE 1 = 0", vobjCnn, strMsg) = Valvano.EcDataObj.eDataErr.ReadError Then
+            If Not EsisteCampo(vobjCnn, "DATI2901", "CodiceFiscale") Then
                 strMsg = eseguiComandoSQL(cmdSQL, vobjCnn)
                 If (strMsg.Length > 0) Then Throw New Exception(strMsg)
             End If
-            Valvano.EcDataObj.EcObjClose(rs)
 
             ' Aggiunge campo a tabella Immagini 2203 (DB Preventivi Addizionali)
             cmdSQL = "ALTER TABLE IMMAGINI2203 ADD COLUMN Descrizione01 nvarchar(255) NULL"
-            If Valvano.EcDataObj.EcForwardOnly(rs, "SELECT Descrizione01 FROM IMMAGINI2203 WHERE 1 = 0", vobjCnn, strMsg) = Valvano.EcDataObj.eDataErr.ReadError Then
+            If Not EsisteCampo(vobjCnn, "IMMAGINI2203", "Descrizione01") Then
                 strMsg = eseguiComandoSQL(cmdSQL, vobjCnn)
                 If (strMsg.Length > 0) Then Throw New Exception(strMsg)
             End If
-            Valvano.EcDataObj.EcObjClose(rs)
 
             ' Aggiorna versione
             strMsg = eseguiComandoSQL("UPDATE Versione SET Versione = '2.13'", vobjCnn)

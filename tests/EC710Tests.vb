@@ -6,9 +6,10 @@ Imports System.Xml.Linq
 Public Class EC710Tests
 
     ''' <summary>
-    ''' Converts data/Ec610.sql, changed first by the given statements; returns DataModel.xml.
+    ''' Runs 710v2v3 on a folder with data/Ec610.sql as Ec610.mdb, changed first by the given
+    ''' statements; returns the folder.
     ''' </summary>
-    Private Shared Function Converti(ByVal ParamArray astrSql() As String) As XElement
+    Private Shared Function EseguiSuLavoro(ByVal ParamArray astrSql() As String) As String
         Dim strDir = NewFolder()
         Dim strMdb = Path.Combine(strDir, "Ec610.mdb")
         ExecScript(strMdb, "Ec610.sql")
@@ -16,7 +17,15 @@ Public Class EC710Tests
             Exec(strMdb, strSql)
         Next
         Assert.Equal(0, RunMiroTro(NewFolder(), 60, "710v2v3", strDir))
-        Assert.False(File.Exists(strMdb))
+        Return strDir
+    End Function
+
+    ''' <summary>
+    ''' Converts data/Ec610.sql, changed first by the given statements; returns DataModel.xml.
+    ''' </summary>
+    Private Shared Function Converti(ByVal ParamArray astrSql() As String) As XElement
+        Dim strDir = EseguiSuLavoro(astrSql)
+        Assert.False(File.Exists(Path.Combine(strDir, "Ec610.mdb")))
         Return XElement.Load(Path.Combine(strDir, "DataModel.xml"))
     End Function
 
@@ -75,12 +84,8 @@ Public Class EC710Tests
 
     <Fact>
     Public Sub AJobThatFailsToConvertIsKept()
-        Dim strDir = NewFolder()
-        Dim strMdb = Path.Combine(strDir, "Ec610.mdb")
-        ExecScript(strMdb, "Ec610.sql")
-        Exec(strMdb, "DROP TABLE Versione")
-        Assert.Equal(0, RunMiroTro(NewFolder(), 60, "710v2v3", strDir))
-        Assert.True(File.Exists(strMdb))
+        Dim strDir = EseguiSuLavoro("DROP TABLE Versione")
+        Assert.True(File.Exists(Path.Combine(strDir, "Ec610.mdb")))
         Assert.False(File.Exists(Path.Combine(strDir, "DataModel.xml")))
     End Sub
 
