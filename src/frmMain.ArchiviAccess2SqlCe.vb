@@ -51,7 +51,7 @@ Partial Public Class frmMain
                     blnOk = False
                 ElseIf _
                     strVersione = DB_VERSION_2_10 OrElse strVersione = DB_VERSION_2_11 OrElse strVersione = DB_VERSION_2_12 OrElse _
-                    strVersione = DB_VERSION_2_13 OrElse strVersione = "2.14" Then
+                    strVersione = DB_VERSION_2_13 OrElse strVersione = DB_VERSION_2_14 Then
                     Try
                         ' The backup name appends the local time as yyyyMMddHHmmss plus ".bak".
                         ' Overwrite is True, so a second run in the same second replaces the
@@ -135,10 +135,10 @@ Partial Public Class frmMain
                                             ' Codice -1 must exist. It is added only when the
                                             ' count is zero, so running the conversion again never
                                             ' creates a duplicate.
-                                            If CInt(SqlField(conNew, String.Format("SELECT COUNT(Codice) FROM DITTE0 WHERE Codice = {0}", SqlFormatField(-1, VariantType.Integer)), 0, VariantType.String)) = 0 Then
+                                            If CInt(SqlField(conNew, String.Format("SELECT COUNT(Codice) FROM DITTE0 WHERE Codice = {0}", SqlFormatField(ID_DITTA_DUMMY, VariantType.Integer)), 0, VariantType.String)) = 0 Then
                                                 ' The doubled apostrophe escapes the quote inside
                                                 ' the SQL string literal.
-                                                Dim strSqlDitta As String = String.Format("INSERT INTO DITTE0 (Codice, Ditta) VALUES ({0}, '{1}')", SqlFormatField(-1, VariantType.Integer), "ditta fittizia, serve per l''integrità referenziale: NON CANCELLARE!!!")
+                                                Dim strSqlDitta As String = String.Format("INSERT INTO DITTE0 (Codice, Ditta) VALUES ({0}, '{1}')", SqlFormatField(ID_DITTA_DUMMY, VariantType.Integer), "ditta fittizia, serve per l''integrità referenziale: NON CANCELLARE!!!")
                                                 strTmp = EcSqlExec(conNew, strSqlDitta, 1)
                                                 If strTmp.Length > 0 Then
                                                     Throw New Exception("Errore inserimento ditta -1 db SQLCE (" & strFileNameNewDB & "): " & strTmp)

@@ -450,12 +450,12 @@ Partial Public Class frmMain
         ' COUNT returns 0 only when no row with Codice -1 exists, so the insert happens at most
         ' once.
         If checkInt(SqlFieldEx(vobjCnn, String.Format("SELECT COUNT(Codice) FROM DITTE0 WHERE Codice = {0}", _
-                                            SqlFormatField(-1, VariantType.Integer)))) = 0 Then
+                                            SqlFormatField(ID_DITTA_DUMMY, VariantType.Integer)))) = 0 Then
 
             ' The doubled quote inside the literal is the SQL escape for a single apostrophe in
             ' the stored text.
             Dim strSQL As String = String.Format("INSERT INTO DITTE0 (Codice, Ditta) VALUES ({0}, 'ditta fittizia, serve per l''integrità referenziale: NON CANCELLARE!!!')", _
-                                                 SqlFormatField(-1, VariantType.Integer))
+                                                 SqlFormatField(ID_DITTA_DUMMY, VariantType.Integer))
             strRet = eseguiComandoSQL(strSQL, vobjCnn)
 
         End If

@@ -425,7 +425,7 @@ Partial Public Class frmMain
             ' blnRet is overwritten by every step that runs, so the outcome rests on this final
             ' check. A failed step leaves its old version, the later checks are skipped, and the
             ' function returns False.
-            If strVersioneDB <> "2.14" Then
+            If strVersioneDB <> DB_CURRENT_VERSION Then
                 If vblnShowError Then
                     strMsg = ECStringFormat(My.Resources.strDbErr04, DB_VERSION_27, strVersioneDB) &
                              ECStringFormat("\n\n") &

@@ -381,9 +381,9 @@ Partial Public Class frmMain
             ' This catches three cases: a failed step, whose version write never ran; a version
             ' older than 2.10 or unknown, which no step matches; and a version already past 2.14.
             ' In each case the result is False.
-            If strVer <> "2.14" Then
+            If strVer <> DB_CURRENT_VERSION Then
                 If (vblnShowError) Then
-                    s = ECStringFormat(My.Resources.strDbErr05, "2.14", strVer) & ECStringFormat("\n\n") & ECStringFormat(My.Resources.strDbErrPaths, AddSlash(Me.mstrArchUsPath))
+                    s = ECStringFormat(My.Resources.strDbErr05, DB_CURRENT_VERSION, strVer) & ECStringFormat("\n\n") & ECStringFormat(My.Resources.strDbErrPaths, AddSlash(Me.mstrArchUsPath))
                     ' The message needs both vblnShowError and a non-silent form. The False result
                     ' is set either way.
                     If (Not Me.mblnSilent) Then MsgBox(s, MsgBoxStyle.Exclamation, My.Resources.strMsgboxTitle)
