@@ -522,17 +522,16 @@ Public Class DataModel
         ' Radiators with MontanteVista set are left out of the count. One row is produced per
         ' distinct combination of the six valve fields, with Numero holding how many radiators
         ' share it.
-        Dim tmp1 = From objI In Radiatori() Where objI.MontanteVista = False
+        Dim qryDist = From objI In Radiatori() Where objI.MontanteVista = False
                                                            Select objI Group By Marca = objI.Valvola.Marca, Modello = objI.Valvola.Modello,
                 Diametro = objI.Valvola.Diametro, TipolDescr = objI.Valvola.TipolDescr, MaterialeTubo = objI.Valvola.MaterialeTubo, Tipo = objI.Valvola.Tipo Into Group
-        Dim tmp2 = (From objR In tmp1 Select New ItemGroup With {.Marca = objR.Marca, .Modello = objR.Modello, .Tipo = objR.Tipo, .Dimens = objR.Diametro, .MaterialeTubo = objR.MaterialeTubo, .Codice = objR.TipolDescr, .Numero = objR.Group.Count()}).OrderBy(
+        Return (From objR In qryDist Select New ItemGroup With {.Marca = objR.Marca, .Modello = objR.Modello, .Tipo = objR.Tipo, .Dimens = objR.Diametro, .MaterialeTubo = objR.MaterialeTubo, .Codice = objR.TipolDescr, .Numero = objR.Group.Count()}).OrderBy(
             Function(objR) objR.Marca).ThenBy(
             Function(objR) objR.Modello).ThenBy(
             Function(objR) objR.Dimens).ThenBy(
             Function(objR) objR.Codice).ThenBy(
             Function(objR) objR.MaterialeTubo).ThenBy(
             Function(objR) objR.Tipo).ToList
-        Return tmp2
     End Function
     ''' <summary>
     ''' Restituisce il raggruppamento per dimensione e tipologia dei detentori
@@ -541,27 +540,26 @@ Public Class DataModel
     ''' <remarks></remarks>
     Public Function DistDetentori() As List(Of ItemGroup)
         ' Same grouping as DistValvole, applied to the lockshield side (Detentore).
-        Dim tmp1 = From objI In Radiatori() Where objI.MontanteVista = False
+        Dim qryDist = From objI In Radiatori() Where objI.MontanteVista = False
                                                            Select objI Group By Marca = objI.Detentore.Marca, Modello = objI.Detentore.Modello,
                 Diametro = objI.Detentore.Diametro, TipolDescr = objI.Detentore.TipolDescr, MaterialeTubo = objI.Detentore.MaterialeTubo, Tipo = objI.Detentore.Tipo Into Group
-        Dim tmp2 = (From objR In tmp1 Select New ItemGroup With {.Marca = objR.Marca, .Modello = objR.Modello, .Tipo = objR.Tipo, .Dimens = objR.Diametro, .MaterialeTubo = objR.MaterialeTubo, .Codice = objR.TipolDescr, .Numero = objR.Group.Count()}).OrderBy(
+        Return (From objR In qryDist Select New ItemGroup With {.Marca = objR.Marca, .Modello = objR.Modello, .Tipo = objR.Tipo, .Dimens = objR.Diametro, .MaterialeTubo = objR.MaterialeTubo, .Codice = objR.TipolDescr, .Numero = objR.Group.Count()}).OrderBy(
             Function(objR) objR.Marca).ThenBy(
             Function(objR) objR.Modello).ThenBy(
             Function(objR) objR.Dimens).ThenBy(
             Function(objR) objR.Codice).ThenBy(
             Function(objR) objR.MaterialeTubo).ThenBy(
             Function(objR) objR.Tipo).ToList
-        Return tmp2
     End Function
     ''' <summary>
     ''' The returned Radiatore objects serve only as rows. NumElementiRadiatore holds the number of
     ''' radiators in the group, not a count of elements.
     ''' </summary>
     Public Function DistTestine() As List(Of Radiatore)
-        Dim tmp1 = From objI In Radiatori() Where objI.MontanteVista = False
+        Dim qryDist = From objI In Radiatori() Where objI.MontanteVista = False
                                                                        Select objI Group By
                 TipoTestina = objI.TipoTestina, MarcaTestina = objI.MarcaTestina, ModelloTestina = objI.ModelloTestina, MontaggioTestinaTermostatica = objI.MontaggioTestinaTermostatica Into Group
-        Dim tmp2 = (From objR In tmp1
+        Return (From objR In qryDist
                     Select New Radiatore With {.TipoTestina = objR.TipoTestina,
                     .MarcaTestina = objR.MarcaTestina,
                     .ModelloTestina = objR.ModelloTestina,
@@ -571,17 +569,16 @@ Public Class DataModel
             Function(objR) objR.ModelloTestina).ThenBy(
             Function(objR) objR.TipoTestina).ThenBy(
             Function(objR) objR.MontaggioTestinaTermostatica).ToList
-        Return tmp2
     End Function
     ''' <summary>
     ''' Rows are Radiatore objects again, with NumElementiRadiatore carrying the group count.
     ''' MontanteVista radiators are excluded here too.
     ''' </summary>
     Public Function DistRipartitori() As List(Of Radiatore)
-        Dim tmp1 = From objI In Radiatori() Where objI.MontanteVista = False
+        Dim qryDist = From objI In Radiatori() Where objI.MontanteVista = False
                                                                        Select objI Group By
                 TipoInstallazione = objI.TipoInstallazione, MarcaContatoreIndiretto = objI.MarcaContatoreIndiretto, ModelloContatoreIndiretto = objI.ModelloContatoreIndiretto Into Group
-        Dim tmp2 = (From objR In tmp1
+        Return (From objR In qryDist
                     Select New Radiatore With {
                     .TipoInstallazione = objR.TipoInstallazione,
                     .MarcaContatoreIndiretto = objR.MarcaContatoreIndiretto,
@@ -590,7 +587,6 @@ Public Class DataModel
             Function(objR) objR.MarcaContatoreIndiretto).ThenBy(
             Function(objR) objR.ModelloContatoreIndiretto).ThenBy(
             Function(objR) objR.TipoInstallazione).ToList
-        Return tmp2
     End Function
     ''' <summary>
     ''' 
@@ -599,12 +595,11 @@ Public Class DataModel
     ''' <remarks></remarks>
     Public Function DistRadiatori() As List(Of Radiatore)
         ' Unlike the other Dist lists, this one counts MontanteVista radiators as well.
-        Dim tmp1 = From objI In Radiatori()
+        Dim qryDist = From objI In Radiatori()
                                                                        Select objI Group By
                 DescrRadiatoreInRiga = objI.DescrRadiatoreInRiga Into Group
-        Dim tmp2 = (From objR In tmp1
+        Return (From objR In qryDist
                     Select New Radiatore With {.Descrizione = objR.DescrRadiatoreInRiga, .NumElementiRadiatore = objR.Group.Count()}).OrderBy(Function(objR) objR.Descrizione).ToList
-        Return tmp2
     End Function
     ''' <summary>
     ''' Ritorna i dispositivi diretti censiti
@@ -614,10 +609,10 @@ Public Class DataModel
     Public Function DistContDiretti() As List(Of Edificio)
         ' Only buildings with UsoContatoreEdificio set are counted. The returned Edificio objects
         ' are rows, and NumeroCivico carries the group count as text.
-        Dim tmp1 = From objI In Edifici Where objI.UsoContatoreEdificio = True
+        Dim qryDist = From objI In Edifici Where objI.UsoContatoreEdificio = True
                                                                        Select objI Group By
                 TipoContatoreCentrale = objI.TipoContatoreCentrale, MarcaContatoreCentrale = objI.MarcaContatoreCentrale, ModelloContatoreCentrale = objI.ModelloContatoreCentrale Into Group
-        Dim tmp2 = (From objR In tmp1
+        Return (From objR In qryDist
                     Select New Edificio With {.TipoContatoreCentrale = objR.TipoContatoreCentrale,
                     .MarcaContatoreCentrale = objR.MarcaContatoreCentrale,
                     .ModelloContatoreCentrale = objR.ModelloContatoreCentrale,
@@ -625,7 +620,6 @@ Public Class DataModel
             Function(objE) objE.MarcaContatoreCentrale).ThenBy(
             Function(objE) objE.ModelloContatoreCentrale).ThenBy(
             Function(objE) objE.TipoContatoreCentrale).ToList
-        Return tmp2
     End Function
     ''' <summary>
     ''' Ritorna la tipologia dei dispositivi sotto forma di items
@@ -635,16 +629,15 @@ Public Class DataModel
     Public Function DistContDirettiApp() As List(Of ItemGroup)
         ' Only apartments with ContDiretti set are counted, one row per type, brand and model
         ' combination.
-        Dim tmp1 = From objI In Appartamenti() Where objI.ContDiretti = True
+        Dim qryDist = From objI In Appartamenti() Where objI.ContDiretti = True
                                                                        Select objI Group By
                 TipoContatoreDiretto = objI.TipoContatoreDiretto, MarcaContatoreDiretto = objI.MarcaContatoreDiretto, ModelloContatoreDiretto = objI.ModelloContatoreDiretto Into Group
-        Dim tmp2 = (From objR In tmp1
+        Return (From objR In qryDist
                     Select New ItemGroup With {.Tipo = objR.TipoContatoreDiretto, .Marca = objR.MarcaContatoreDiretto, .Modello = objR.ModelloContatoreDiretto,
                 .Numero = objR.Group.Count()}).OrderBy(
                     Function(objE) objE.Marca).ThenBy(
                     Function(objE) objE.Modello).ThenBy(
                     Function(objE) objE.Tipo).ToList
-        Return tmp2
     End Function
     ''' <summary>
     ''' Ritorna il raggruppamento per dimens e tipologia delle valvole
@@ -658,15 +651,15 @@ Public Class DataModel
             ' descending. OrderByDescending is stable and grouping keeps first-seen order, so
             ' groups with equal counts come out in ascending code order thanks to the Order By
             ' before grouping.
-            Dim tmp1 = From objI In Radiatori()
+            Dim qryDist = From objI In Radiatori()
                              Where objI.Valvola.Codice.Length > 0
                              Order By objI.Valvola.Codice
                              Select objI Group By
                              Codice = objI.Valvola.Codice,
                              Marca = objI.Valvola.Marca, Modello = objI.Valvola.Modello, Tipo = objI.Valvola.Tipo, Diametro = objI.Valvola.Diametro Into Group
-            Dim tmp2 = From objR In tmp1
+            Dim qryItems = From objR In qryDist
                    Select New ItemGroup With {.Codice = objR.Codice, .Marca = objR.Marca, .Modello = objR.Modello, .Tipo = objR.Tipo, .Dimens = objR.Diametro, .Numero = objR.Group.Count()}
-            Return tmp2.OrderByDescending(Function(o) o.Numero).ToList
+            Return qryItems.OrderByDescending(Function(o) o.Numero).ToList
         End Get
     End Property
     ''' <summary>
@@ -678,31 +671,31 @@ Public Class DataModel
     <XmlIgnore()> Public ReadOnly Property GroupDetentori() As List(Of ItemGroup)
         Get
             ' Same rules as GroupValvole, applied to the lockshields.
-            Dim tmp1 = From objI In Radiatori()
+            Dim qryDist = From objI In Radiatori()
                              Where objI.Detentore.Codice.Length > 0
                              Order By objI.Detentore.Codice
                              Select objI Group By
                              Codice = objI.Detentore.Codice,
                              Marca = objI.Detentore.Marca, Modello = objI.Detentore.Modello, Tipo = objI.Detentore.Tipo, Diametro = objI.Detentore.Diametro Into Group
-            Dim tmp2 = From objR In tmp1
+            Dim qryItems = From objR In qryDist
                    Select New ItemGroup With {.Codice = objR.Codice, .Marca = objR.Marca, .Modello = objR.Modello, .Tipo = objR.Tipo, .Dimens = objR.Diametro, .Numero = objR.Group.Count()}
-            Return tmp2.OrderByDescending(Function(o) o.Numero).ToList
+            Return qryItems.OrderByDescending(Function(o) o.Numero).ToList
         End Get
     End Property
     <XmlIgnore()> Public ReadOnly Property GroupRadiatori() As List(Of ItemGroup)
         Get
             ' Radiators with an empty code are skipped. With no ordering before grouping, groups
             ' with equal counts keep the order in which the radiator list first meets them.
-            Dim tmp1 = From objI In Me.Radiatori()
+            Dim qryDist = From objI In Me.Radiatori()
                          Where objI.CodiceRadiatore.Length > 0
                          Select objI Group By
                          CodiceRadiatore = objI.CodiceRadiatore,
                          MarcaRadiatore = objI.MarcaRadiatore, ModelloRadiatore = objI.ModelloRadiatore, TipoRadiatore = objI.TipoRadiatore, LarghezzaRadiatore = objI.LarghezzaRadiatore, AltezzaRadiatore = objI.AltezzaRadiatore, ProfonditaRadiatore = objI.ProfonditaRadiatore Into Group
-            Dim tmp2 = From objR In tmp1
+            Dim qryItems = From objR In qryDist
                        Select New ItemGroup With {.Codice = objR.CodiceRadiatore, .Marca = objR.MarcaRadiatore, .Modello = objR.ModelloRadiatore, .Tipo = objR.TipoRadiatore,
                                                   .Dimens = String.Format("{0}/{1}/{2}", objR.LarghezzaRadiatore, objR.AltezzaRadiatore, objR.ProfonditaRadiatore),
                                                   .Numero = objR.Group.Count()}
-            Return tmp2.OrderByDescending(Function(o) o.Numero).ToList
+            Return qryItems.OrderByDescending(Function(o) o.Numero).ToList
         End Get
     End Property
     <XmlIgnore()> Public ReadOnly Property Amministratore() As String
@@ -801,14 +794,13 @@ Public Class DataModel
             ' in the residue as well.
             t = Math.Round(1000 * t / p1, 3)
             y = y + t
-            Dim x = t
             ' Every apartment tying at the current maximum is collected. A larger share clears the
             ' ones collected so far.
-            If x > imax Then
+            If t > imax Then
                 imax = t
                 lstApp.Clear()
                 lstApp.Add(objA)
-            ElseIf x = imax Then
+            ElseIf t = imax Then
                 lstApp.Add(objA)
             End If
             If vblnH = True Then

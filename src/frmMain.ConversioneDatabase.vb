@@ -14,12 +14,6 @@ Imports Valvano.EcDataObj
 Partial Public Class frmMain
     Inherits System.Windows.Forms.Form
 
-
-#Region "Variabili e costanti"
-
-
-#End Region
-
 #Region "Funzioni e Sub di conversione database"
 
     ''' <summary>

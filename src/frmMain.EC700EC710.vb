@@ -24,8 +24,6 @@ Partial Public Class frmMain
         Dim objRd As OleDb.OleDbDataReader = Nothing
         Dim strSQL As String
 
-        Dim objItem As Object
-
         Try
             strFileMDB = Valvano.EcSystem.AddSlash(Valvano.EcSystem.IniGetPath("EC700.INI", "ARCHIVIUT", "EC700")) & "UsFile.data"
             strFileSDF = Valvano.EcSystem.IniGetPath("EC700v6.INI", "ARCHIVIUT", "EC700v6") & "UsFile.sdf"
@@ -84,8 +82,7 @@ Partial Public Class frmMain
                         End If
                         ' objRd is reused for the RelTecnica query, so it is closed here whether
                         ' or not the first read succeeded.
-                        objItem = objRd
-                        EcDataObj.EcObjClose(objItem)
+                        EcDataObj.EcObjClose(objRd)
                     End If
 
                     If blnRelTecnicaEmpty = True Then
@@ -103,28 +100,22 @@ Partial Public Class frmMain
                                 End If
                             Loop
                         End If
-                        objItem = objRd
-                        EcDataObj.EcObjClose(objItem)
+                        EcDataObj.EcObjClose(objRd)
                     End If
 
-                    objItem = cnMAccess
-                    EcDataObj.EcObjClose(objItem)
+                    EcDataObj.EcObjClose(cnMAccess)
                 End If
 
-                objItem = cnSdf
-                EcDataObj.EcObjClose(objItem)
+                EcDataObj.EcObjClose(cnSdf)
             End If
         Catch ex As Exception
             If mblnSilent = False Then
                 MsgBox("MiroTro EC700UsFileV5toV6 error: " & ex.Message)
             End If
             ' Closes whichever reader and connections were opened before the failure.
-            objItem = objRd
-            EcDataObj.EcObjClose(objItem)
-            objItem = cnSdf
-            EcDataObj.EcObjClose(objItem)
-            objItem = cnMAccess
-            EcDataObj.EcObjClose(objItem)
+            EcDataObj.EcObjClose(objRd)
+            EcDataObj.EcObjClose(cnSdf)
+            EcDataObj.EcObjClose(cnMAccess)
         End Try
     End Sub
 
@@ -208,7 +199,6 @@ Partial Public Class frmMain
         Dim rsRadCurve As OleDb.OleDbDataReader
         Dim strFMdbVersion As String
         Dim intSensTemp As Integer
-        Dim objItem As Object
 
         Try
             objFS = New DataModel
@@ -237,8 +227,7 @@ Partial Public Class frmMain
                     EC710V2toV3_Model(objFS, rsLav, intSensTemp)
                 Loop
             End If
-            objItem = rsLav
-            EcDataObj.EcObjClose(objItem)
+            EcDataObj.EcObjClose(rsLav)
 
             'lettura edifici
             If EcDataObj.EcForwardOnly(rsEdi, "SELECT * FROM Edifici ORDER BY Numero", cnMAccess, strError) = EcDataObj.eDataErr.Read Then
@@ -289,27 +278,22 @@ Partial Public Class frmMain
                                                 EC710V2toV3_Model(objRadCurva, rsRadCurve)
                                             Loop
                                         End If
-                                        objItem = rsRadCurve
-                                        EcDataObj.EcObjClose(objItem)
+                                        EcDataObj.EcObjClose(rsRadCurve)
                                     End If
 
                                 Loop
                             End If
                             ' Each nested reader is reused for the next parent row. It is closed
                             ' after every inner loop so the next open starts fresh.
-                            objItem = rsRad
-                            EcDataObj.EcObjClose(objItem)
+                            EcDataObj.EcObjClose(rsRad)
                         Loop
                     End If
-                    objItem = rsApp
-                    EcDataObj.EcObjClose(objItem)
+                    EcDataObj.EcObjClose(rsApp)
 
                 Loop
             End If
-            objItem = rsEdi
-            EcDataObj.EcObjClose(objItem)
-            objItem = cnMAccess
-            EcDataObj.EcObjClose(objItem)
+            EcDataObj.EcObjClose(rsEdi)
+            EcDataObj.EcObjClose(cnMAccess)
 
             ' Run after every collection is filled, so each child links back to its parent before
             ' the model is saved.
@@ -337,8 +321,7 @@ Partial Public Class frmMain
         End Try
 
         ' Reached only after an exception. The caller then gets Nothing.
-        objItem = cnMAccess
-        EcDataObj.EcObjClose(objItem)
+        EcDataObj.EcObjClose(cnMAccess)
 
         Return Nothing
     End Function
@@ -374,7 +357,7 @@ Partial Public Class frmMain
 
             ' The old count is shifted down by one and floored at 0 before the cast to the enum,
             ' e.g. 3 becomes 2, while 1 and 0 both become 0.
-            .SensoriTemperatura = CType(Math.Max(CInt(vintSensTemp) - 1, 0), eContSensoriTemperatura)
+            .SensoriTemperatura = CType(Math.Max(vintSensTemp - 1, 0), eContSensoriTemperatura)
             .EnergiaPerUR = CDbl(EcBase.NullDef(objReader.Item("EnergiaPerUR"), 0))
             ' The value is editable only when a positive energy per unit was stored.
             .EditEnergiaPerUR = (.EnergiaPerUR > 0)

@@ -8,8 +8,6 @@ Imports Valvano.EcBase
 Partial Public Class frmMain
     Inherits System.Windows.Forms.Form
 
-    'Richiesto da Progettazione Windows Form
-
     ''' <summary>
     ''' Fills a Radiatore from one row of an older job file. Columns read without an IsKey check
     ''' must exist in every source version. Guarded columns may be absent, and then the object keeps

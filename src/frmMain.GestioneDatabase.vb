@@ -144,12 +144,11 @@ Partial Public Class frmMain
                                ByVal vintType As VariantType,
                                ByVal vobjTr As Data.Common.DbTransaction) As Object
 
-        Dim strSql As String = vstrSql
         Dim blnAlreadyOpen As Boolean = False
         Dim objRes As Object = Nothing
 
         If apriConnessione(vconData, blnAlreadyOpen) Then
-            objRes = EcDataObj.SqlField(vconData, AdjustSQL(strSql, vconData), vintField, vintType, vobjTr)
+            objRes = EcDataObj.SqlField(vconData, AdjustSQL(vstrSql, vconData), vintField, vintType, vobjTr)
             ' The connection is closed only when this call opened it and CanKeepOpen is False.
             ' Every other connection is left open for the caller.
             If Not CanKeepOpen(vconData) AndAlso Not blnAlreadyOpen Then chiudiConnessione(vconData)
@@ -244,12 +243,11 @@ Partial Public Class frmMain
     Friend Function eseguiComandoSQL(ByVal vstrSql As String,
                                      ByVal vobjConnection As Data.Common.DbConnection) As String
 
-        Dim strSql As String = vstrSql
         Dim strErr As String
         Dim blnAlreadyOpen As Boolean = False
 
         If apriConnessione(vobjConnection, blnAlreadyOpen) Then
-            strErr = EcSqlExecEx(vobjConnection, strSql, 0)
+            strErr = EcSqlExecEx(vobjConnection, vstrSql, 0)
             If Not CanKeepOpen(vobjConnection) AndAlso Not blnAlreadyOpen Then chiudiConnessione(vobjConnection)
             Return strErr
         End If
@@ -274,10 +272,7 @@ Partial Public Class frmMain
                                ByVal vlngAff As Int32,
                                ByVal vTrans As Data.Common.DbTransaction) As String
 
-        Dim strErr As String = String.Empty
-        strErr = EcDataObj.EcSqlExec(rconDati, AdjustSQL(vstrSql, rconDati), vlngAff, vTrans)
-
-        Return strErr
+        Return EcDataObj.EcSqlExec(rconDati, AdjustSQL(vstrSql, rconDati), vlngAff, vTrans)
 
     End Function
 
@@ -365,9 +360,7 @@ Partial Public Class frmMain
         Dim strMsg As String
         Dim blnRet As Boolean = True
 
-        Dim objCnn As New OleDb.OleDbConnection()
-
-        objCnn = CType(apriConnessioneDB(AddSlash(mstrArchUsPath) & ECARCH_USDB_NAME_ACE), OleDb.OleDbConnection)
+        Dim objCnn As OleDb.OleDbConnection = CType(apriConnessioneDB(AddSlash(mstrArchUsPath) & ECARCH_USDB_NAME_ACE), OleDb.OleDbConnection)
 
         ' apriConnessioneDB returns Nothing when the archive file cannot be opened. In that case
         ' no upgrade runs and the result is False.

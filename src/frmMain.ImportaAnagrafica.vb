@@ -10,7 +10,6 @@ Partial Public Class frmMain
     ''' </summary>
     Private Sub ImportaAnagrafica(ByVal vblnForce As Boolean)
         Dim rs As OleDb.OleDbDataReader = Nothing
-        Dim w_OBJdl As New Valvano.EcDataLoad
         Dim cn As New OleDb.OleDbConnection
         Dim w_errore As String = ""
         Dim sSQL As String

@@ -7,14 +7,6 @@ Imports Valvano.EcBase
 Partial Public Class frmMain
     Inherits System.Windows.Forms.Form
 
-    ' DB Utente del DB Archivi (ver. 2.13)
-
-    ' DB Utente del DB Archivi (ver. 2.12)
-
-    ' DB Utente del DB Archivi (ver. 2.11)
-
-    ' DB Utente del DB Archivi (ver. 2.10)
-
 #Region "Metodi per la conversione automatica di versioni dei Db Utente"
 
     ''' <summary>
@@ -24,9 +16,7 @@ Partial Public Class frmMain
     ''' <remarks></remarks>
     Private Function AggiornaDBUtenteAccess28to29() As Boolean
         Dim dbEng As New DBEngine
-        Dim s As String
         Dim db As Database
-        Dim objField As Field
         Dim objTbl As TableDef
 
         Try
@@ -267,9 +257,7 @@ Partial Public Class frmMain
     ''' <remarks></remarks>
     Private Function AggiornaDBUtenteAccess27to28() As Boolean
         Dim dbEng As New DBEngine
-        Dim s As String
         Dim db As Database
-        Dim objField As Field
         Dim objTbl As TableDef
 
         Try
@@ -317,9 +305,7 @@ Partial Public Class frmMain
     Friend Function GetVersioneUS_SQLCE() As String
         Dim strVer As String = ""
         Dim blnOpenedCnn As Boolean
-        Dim cnnDB As DbConnection = New OleDbConnection
-
-        cnnDB = apriConnessioneDB(AddSlash(mstrArchUsPath) & ECARCH_USDB_NAME_SQLCE)
+        Dim cnnDB As DbConnection = apriConnessioneDB(AddSlash(mstrArchUsPath) & ECARCH_USDB_NAME_SQLCE)
 
         Call apriConnessione(cnnDB, blnOpenedCnn)
         If ((Not cnnDB Is Nothing) AndAlso _
@@ -346,10 +332,8 @@ Partial Public Class frmMain
         Dim s As String = ""
         Dim blnRet As Boolean = True
         Dim blnOpenedCnn As Boolean
-        Dim cnnDB As DbConnection = New OleDbConnection
-
         ' The connection is always closed before returning, whether or not the upgrade succeeded.
-        cnnDB = apriConnessioneDB(AddSlash(mstrArchUsPath) & ECARCH_USDB_NAME_SQLCE)
+        Dim cnnDB As DbConnection = apriConnessioneDB(AddSlash(mstrArchUsPath) & ECARCH_USDB_NAME_SQLCE)
 
         Call apriConnessione(cnnDB, blnOpenedCnn)
         If ((Not cnnDB Is Nothing) AndAlso _
@@ -408,7 +392,6 @@ Partial Public Class frmMain
     End Function
 
     Private Function AggiornaDBUtenteSqlCe2_14to2_15(ByVal vobjCnn As DbConnection) As Boolean
-        Dim cmdSQL As String
         Dim strMsg As String = ""
 
         Try
