@@ -429,14 +429,14 @@ Public Class DataModel
     ''' <summary>
     ''' Starts at -1 rather than the enum's default of 0.
     ''' </summary>
-    Private mstrTipoV As Valvano.EcDitte.eArcType = CType(-1, Valvano.EcDitte.eArcType)
+    Private mbytTipoV As Valvano.EcDitte.eArcType = CType(-1, Valvano.EcDitte.eArcType)
     Public Property TipoV() As Valvano.EcDitte.eArcType
         Get
-            Return mstrTipoV
+            Return mbytTipoV
         End Get
         Set(ByVal value As Valvano.EcDitte.eArcType)
-            If mstrTipoV <> value Then
-                mstrTipoV = value
+            If mbytTipoV <> value Then
+                mbytTipoV = value
                 SetModified()
                 NotifyPropertyChanged("TipoV")
             End If

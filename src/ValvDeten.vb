@@ -18,7 +18,7 @@ Public Class ValvDeten
     Private mbytPosizione As ePosizioneSxDx = ePosizioneSxDx.Sinistra
     Private mbytTipologia As eTipologiaValvDeten = eTipologiaValvDeten.Dritta
     Private mbytMaterialeTubo As eMaterialeTubo = eMaterialeTubo.Ferro
-    Private mstrDiametroTubo As eDiamTubo = eDiamTubo.None
+    Private mbytDiametroTubo As eDiamTubo = eDiamTubo.None
     Private mintLunghezzaTubo As Integer = 0
     Private mstrCodice As String = ""
 
@@ -135,11 +135,11 @@ Public Class ValvDeten
     End Property
     Public Property DiametroTubo() As eDiamTubo
         Get
-            Return mstrDiametroTubo
+            Return mbytDiametroTubo
         End Get
         Set(ByVal value As eDiamTubo)
-            If mstrDiametroTubo <> value Then
-                mstrDiametroTubo = value
+            If mbytDiametroTubo <> value Then
+                mbytDiametroTubo = value
                 SetModified()
                 NotifyPropertyChanged("DiametroTubo")
                 If TypeOf Parent Is Radiatore Then
@@ -212,35 +212,35 @@ Public Class ValvDeten
         Get
             ' This stays 0 when the diameter is None or belongs to the other material's list, so
             ' the emission is then 0.
-            Dim dblPERC_OUT As Integer = 0
+            Dim intPERC_OUT As Integer = 0
             Select Case MaterialeTubo
                 Case eMaterialeTubo.Ferro
                     ' The values below are the OUT column rounded to a whole number. Keep this
                     ' case list in step with DataModel.ComboDiamInch.
                     Select Case DiametroTubo       '   dblKLM       PERC      OUT 
                         Case eDiamTubo.INCH_3_8    '   0.2431976    4.54%      28.33
-                            dblPERC_OUT = 28
+                            intPERC_OUT = 28
                         Case eDiamTubo.INCH_1_2    '   0.1184371    3.45%      34.49
-                            dblPERC_OUT = 34
+                            intPERC_OUT = 34
                         Case eDiamTubo.INCH_3_4    '   0.0376187    2.49%      43.52
-                            dblPERC_OUT = 44
+                            intPERC_OUT = 44
                         Case eDiamTubo.INCH_1_1      '   0.0093519    1.52%      55.18
-                            dblPERC_OUT = 55
+                            intPERC_OUT = 55
                     End Select
                 ' Every material other than Ferro uses the millimetre sizes, matching the branch
                 ' chosen in DiamTubi and DiamTubiUM.
                 Case Else
                     Select Case DiametroTubo
                         Case eDiamTubo.MILL_10
-                            dblPERC_OUT = 16
+                            intPERC_OUT = 16
                         Case eDiamTubo.MILL_12
-                            dblPERC_OUT = 20
+                            intPERC_OUT = 20
                         Case eDiamTubo.MILL_14
-                            dblPERC_OUT = 23
+                            intPERC_OUT = 23
                         Case eDiamTubo.MILL_16
-                            dblPERC_OUT = 27
+                            intPERC_OUT = 27
                         Case eDiamTubo.MILL_18
-                            dblPERC_OUT = 29
+                            intPERC_OUT = 29
                     End Select
 
             End Select
@@ -249,7 +249,7 @@ Public Class ValvDeten
             ' example, 1/2" iron at 34 over 1250 gives 42.5, which Math.Round takes to 42
             ' (midpoint to even). The product is Integer by Integer, so an extremely long length
             ' overflows before the division.
-            Return CInt(Math.Round(dblPERC_OUT * LunghezzaTubo / 1000))
+            Return CInt(Math.Round(intPERC_OUT * LunghezzaTubo / 1000))
         End Get
     End Property
 

@@ -17,10 +17,10 @@ Partial Public Class frmMain
     Private Sub UpdateRiduttori2_10to2_11(ByVal vobjCnn As DbConnection)
         Dim objRecordset As DbDataReader = Nothing
         Dim strMsg As String = ""
-        Dim blnAccessConnection As Boolean = False
+        Dim blnAlreadyOpen As Boolean = False
 
         ' GROUP BY Pagina yields one row per page, so each page is updated once.
-        objRecordset = eseguiQuery("SELECT DISTINCT Pagina, SUM(Fluido) as Impiego from FLUIDI2002 GROUP BY Pagina", vobjCnn, blnAccessConnection)
+        objRecordset = eseguiQuery("SELECT DISTINCT Pagina, SUM(Fluido) as Impiego from FLUIDI2002 GROUP BY Pagina", vobjCnn, blnAlreadyOpen)
         If Not objRecordset Is Nothing Then
             While objRecordset.Read()
                 strMsg = eseguiComandoSQL("UPDATE PAGINE2000 SET Impiego = " & SqlFormatField(checkInt(objRecordset("Impiego")), VariantType.Integer) & _
@@ -29,13 +29,13 @@ Partial Public Class frmMain
                 ' closed before the throw, because the closing call after the loop is not reached
                 ' once the exception is raised.
                 If strMsg.Length > 0 Then
-                    chiudiDataReader(objRecordset, vobjCnn, blnAccessConnection)
+                    chiudiDataReader(objRecordset, vobjCnn, blnAlreadyOpen)
                     Throw New Exception(strMsg)
                 End If
             End While
         End If
         ' This also runs when the query returned Nothing and the loop was skipped.
-        chiudiDataReader(objRecordset, vobjCnn, blnAccessConnection)
+        chiudiDataReader(objRecordset, vobjCnn, blnAlreadyOpen)
 
     End Sub
 

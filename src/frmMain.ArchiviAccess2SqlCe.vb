@@ -15,7 +15,7 @@ Partial Public Class frmMain
         Dim strFileNameOldDB As String
         Dim strFileNameNewDB As String
         Dim rs As OleDbDataReader = Nothing
-        Dim conStampa As OleDbConnection
+        Dim conOld As OleDbConnection
         Dim conNew As OleDbConnection
         Dim strCampi As String
         Dim strValori As String
@@ -81,15 +81,15 @@ Partial Public Class frmMain
                                 If blnOk Then
                                     blnOk = CheckVersioneUS_ACE(True)
                                     If blnOk Then
-                                        conStampa = New OleDbConnection
+                                        conOld = New OleDbConnection
                                         Try
-                                            If EcDatabase(conStampa, OLEDB_PROVIDER_ACE, strFileNameOldDB, "", DB_PASSWORD, strTmp) = eDataErr.ReadError Then
+                                            If EcDatabase(conOld, OLEDB_PROVIDER_ACE, strFileNameOldDB, "", DB_PASSWORD, strTmp) = eDataErr.ReadError Then
                                                 Throw New Exception("Errore apertura db Access (" & strFileNameOldDB & "): " & strTmp)
                                             End If
                                             ' Tables are copied one at a time in astrTables order,
                                             ' with one INSERT per source row.
                                             For intLoop1 = astrTables.GetLowerBound(0) To astrTables.GetUpperBound(0)
-                                                If EcForwardOnly(rs, "SELECT * FROM [" & astrTables(intLoop1) & "]", conStampa, strTmp) = eDataErr.ReadError Then
+                                                If EcForwardOnly(rs, "SELECT * FROM [" & astrTables(intLoop1) & "]", conOld, strTmp) = eDataErr.ReadError Then
                                                     Throw New Exception("Errore lettura dati db Access (" & strFileNameOldDB & "): " & strTmp)
                                                 End If
                                                 ' The target table is emptied before its rows are
@@ -153,7 +153,7 @@ Partial Public Class frmMain
                                             EcObjClose(rs)
                                             blnOk = False
                                         End Try
-                                        EcObjClose(conStampa)
+                                        EcObjClose(conOld)
                                     Else
                                         If Not mblnSilent Then MsgBox("Errore di conversione archivio utente Access in " & strFileNameOldDB)
                                     End If
@@ -222,9 +222,8 @@ Partial Public Class frmMain
         Dim intLoop1 As Integer
         Dim strTabellaUtente As String
         Dim strSorgente As String
-        Dim strSpessori As String
+        Dim strTabellaLink As String
         Dim strRotoli As String
-        Dim strSorgenteCatMatconf As String
         Dim conArchUte As OleDbConnection
         Dim blnOk As Boolean
         Dim strTmp As String
@@ -232,9 +231,8 @@ Partial Public Class frmMain
         ' The result stays True unless the folder or file is missing or an exception is thrown.
         AggiornaLinks = True
         strSorgente = ""
-        strSpessori = ""
+        strTabellaLink = ""
         strRotoli = ""
-        strSorgenteCatMatconf = ""
 
         DBA = New Microsoft.Office.Interop.Access.Dao.DBEngine
         If IO.Directory.Exists(mstrArchUsPath) Then
@@ -288,7 +286,7 @@ Partial Public Class frmMain
                             ' for example ECPompe.dat.
                             strSorgente = ";DATABASE=" & AddSlash(mstrArchUsPath) & "EC" & astrTabelle(intLoop1) & ".dat;pwd=<ATTACHED_DB_PASSWORD>"
                             strTabellaUtente = "PAGINE" & astrOpere(intLoop1) & "00"
-                            strSpessori = "DATI" & astrOpere(intLoop1) & "01"
+                            strTabellaLink = "DATI" & astrOpere(intLoop1) & "01"
                             Try
                                 dbaDatabase.TableDefs.Delete(strTabellaUtente)
                             Catch
@@ -296,19 +294,19 @@ Partial Public Class frmMain
                             tdfTableDef = dbaDatabase.CreateTableDef(strTabellaUtente, Microsoft.Office.Interop.Access.Dao.TableDefAttributeEnum.dbAttachSavePWD, "PAGINE", strSorgente)
                             dbaDatabase.TableDefs.Append(tdfTableDef)
                             Try
-                                dbaDatabase.TableDefs.Delete(strSpessori)
+                                dbaDatabase.TableDefs.Delete(strTabellaLink)
                             Catch
                             End Try
-                            tdfTableDef = dbaDatabase.CreateTableDef(strSpessori, Microsoft.Office.Interop.Access.Dao.TableDefAttributeEnum.dbAttachSavePWD, "DATI", strSorgente)
+                            tdfTableDef = dbaDatabase.CreateTableDef(strTabellaLink, Microsoft.Office.Interop.Access.Dao.TableDefAttributeEnum.dbAttachSavePWD, "DATI", strSorgente)
                             dbaDatabase.TableDefs.Append(tdfTableDef)
                             Select Case astrTabelle(intLoop1)
                                 Case "Isolanti"
-                                    strSpessori = "SPESSORI" & astrOpere(intLoop1) & "02"
+                                    strTabellaLink = "SPESSORI" & astrOpere(intLoop1) & "02"
                                     Try
-                                        dbaDatabase.TableDefs.Delete(strSpessori)
+                                        dbaDatabase.TableDefs.Delete(strTabellaLink)
                                     Catch
                                     End Try
-                                    tdfTableDef = dbaDatabase.CreateTableDef(strSpessori, Microsoft.Office.Interop.Access.Dao.TableDefAttributeEnum.dbAttachSavePWD, "SPESSORI", strSorgente)
+                                    tdfTableDef = dbaDatabase.CreateTableDef(strTabellaLink, Microsoft.Office.Interop.Access.Dao.TableDefAttributeEnum.dbAttachSavePWD, "SPESSORI", strSorgente)
                                     dbaDatabase.TableDefs.Append(tdfTableDef)
                                 Case "Pannelli"
                                     strRotoli = "ROTOLI" & astrOpere(intLoop1) & "03"
@@ -318,87 +316,87 @@ Partial Public Class frmMain
                                     End Try
                                     tdfTableDef = dbaDatabase.CreateTableDef(strRotoli, Microsoft.Office.Interop.Access.Dao.TableDefAttributeEnum.dbAttachSavePWD, "ROTOLI", strSorgente)
                                     dbaDatabase.TableDefs.Append(tdfTableDef)
-                                    strSpessori = "TUBAZIONI" & astrOpere(intLoop1) & "02"
+                                    strTabellaLink = "TUBAZIONI" & astrOpere(intLoop1) & "02"
                                     Try
-                                        dbaDatabase.TableDefs.Delete(strSpessori)
+                                        dbaDatabase.TableDefs.Delete(strTabellaLink)
                                     Catch
                                     End Try
-                                    tdfTableDef = dbaDatabase.CreateTableDef(strSpessori, Microsoft.Office.Interop.Access.Dao.TableDefAttributeEnum.dbAttachSavePWD, "TUBAZIONI", strSorgente)
+                                    tdfTableDef = dbaDatabase.CreateTableDef(strTabellaLink, Microsoft.Office.Interop.Access.Dao.TableDefAttributeEnum.dbAttachSavePWD, "TUBAZIONI", strSorgente)
                                     dbaDatabase.TableDefs.Append(tdfTableDef)
                                 Case "Pompe"
                                     ' Pompe pairs with "6", which produces COEFFICIENTI604,
                                     ' CURVE602 and PUNTI603 in addition to PAGINE600 and DATI601.
-                                    strSpessori = "COEFFICIENTI" & astrOpere(intLoop1) & "04"
+                                    strTabellaLink = "COEFFICIENTI" & astrOpere(intLoop1) & "04"
                                     Try
-                                        dbaDatabase.TableDefs.Delete(strSpessori)
+                                        dbaDatabase.TableDefs.Delete(strTabellaLink)
                                     Catch
                                     End Try
-                                    tdfTableDef = dbaDatabase.CreateTableDef(strSpessori, Microsoft.Office.Interop.Access.Dao.TableDefAttributeEnum.dbAttachSavePWD, "COEFFICIENTI", strSorgente)
+                                    tdfTableDef = dbaDatabase.CreateTableDef(strTabellaLink, Microsoft.Office.Interop.Access.Dao.TableDefAttributeEnum.dbAttachSavePWD, "COEFFICIENTI", strSorgente)
                                     dbaDatabase.TableDefs.Append(tdfTableDef)
-                                    strSpessori = "CURVE" & astrOpere(intLoop1) & "02"
+                                    strTabellaLink = "CURVE" & astrOpere(intLoop1) & "02"
                                     Try
-                                        dbaDatabase.TableDefs.Delete(strSpessori)
+                                        dbaDatabase.TableDefs.Delete(strTabellaLink)
                                     Catch
                                     End Try
-                                    tdfTableDef = dbaDatabase.CreateTableDef(strSpessori, Microsoft.Office.Interop.Access.Dao.TableDefAttributeEnum.dbAttachSavePWD, "CURVE", strSorgente)
+                                    tdfTableDef = dbaDatabase.CreateTableDef(strTabellaLink, Microsoft.Office.Interop.Access.Dao.TableDefAttributeEnum.dbAttachSavePWD, "CURVE", strSorgente)
                                     dbaDatabase.TableDefs.Append(tdfTableDef)
-                                    strSpessori = "PUNTI" & astrOpere(intLoop1) & "03"
+                                    strTabellaLink = "PUNTI" & astrOpere(intLoop1) & "03"
                                     Try
-                                        dbaDatabase.TableDefs.Delete(strSpessori)
+                                        dbaDatabase.TableDefs.Delete(strTabellaLink)
                                     Catch
                                     End Try
-                                    tdfTableDef = dbaDatabase.CreateTableDef(strSpessori, Microsoft.Office.Interop.Access.Dao.TableDefAttributeEnum.dbAttachSavePWD, "PUNTI", strSorgente)
+                                    tdfTableDef = dbaDatabase.CreateTableDef(strTabellaLink, Microsoft.Office.Interop.Access.Dao.TableDefAttributeEnum.dbAttachSavePWD, "PUNTI", strSorgente)
                                     dbaDatabase.TableDefs.Append(tdfTableDef)
                                 Case "Strutture"
-                                    strSpessori = "FREQUENZE" & astrOpere(intLoop1) & "03"
+                                    strTabellaLink = "FREQUENZE" & astrOpere(intLoop1) & "03"
                                     Try
-                                        dbaDatabase.TableDefs.Delete(strSpessori)
+                                        dbaDatabase.TableDefs.Delete(strTabellaLink)
                                     Catch
                                     End Try
-                                    tdfTableDef = dbaDatabase.CreateTableDef(strSpessori, Microsoft.Office.Interop.Access.Dao.TableDefAttributeEnum.dbAttachSavePWD, "FREQUENZE", strSorgente)
+                                    tdfTableDef = dbaDatabase.CreateTableDef(strTabellaLink, Microsoft.Office.Interop.Access.Dao.TableDefAttributeEnum.dbAttachSavePWD, "FREQUENZE", strSorgente)
                                     dbaDatabase.TableDefs.Append(tdfTableDef)
-                                    strSpessori = "DETTAGLI" & astrOpere(intLoop1) & "02"
+                                    strTabellaLink = "DETTAGLI" & astrOpere(intLoop1) & "02"
                                     Try
-                                        dbaDatabase.TableDefs.Delete(strSpessori)
+                                        dbaDatabase.TableDefs.Delete(strTabellaLink)
                                     Catch
                                     End Try
-                                    tdfTableDef = dbaDatabase.CreateTableDef(strSpessori, Microsoft.Office.Interop.Access.Dao.TableDefAttributeEnum.dbAttachSavePWD, "DETTAGLI", strSorgente)
+                                    tdfTableDef = dbaDatabase.CreateTableDef(strTabellaLink, Microsoft.Office.Interop.Access.Dao.TableDefAttributeEnum.dbAttachSavePWD, "DETTAGLI", strSorgente)
                                     dbaDatabase.TableDefs.Append(tdfTableDef)
                                 Case "Tubazioni"
                                     ' This link keeps a fixed name with no work code in it.
-                                    strSpessori = "LINK_IMPIEGHI"
+                                    strTabellaLink = "LINK_IMPIEGHI"
                                     Try
-                                        dbaDatabase.TableDefs.Delete(strSpessori)
+                                        dbaDatabase.TableDefs.Delete(strTabellaLink)
                                     Catch
                                     End Try
-                                    tdfTableDef = dbaDatabase.CreateTableDef(strSpessori, Microsoft.Office.Interop.Access.Dao.TableDefAttributeEnum.dbAttachSavePWD, "LINK_IMPIEGHI", strSorgente)
+                                    tdfTableDef = dbaDatabase.CreateTableDef(strTabellaLink, Microsoft.Office.Interop.Access.Dao.TableDefAttributeEnum.dbAttachSavePWD, "LINK_IMPIEGHI", strSorgente)
                                     dbaDatabase.TableDefs.Append(tdfTableDef)
                                 Case "Vari"
-                                    strSpessori = "DETTAGLI" & astrOpere(intLoop1) & "02"
+                                    strTabellaLink = "DETTAGLI" & astrOpere(intLoop1) & "02"
                                     Try
-                                        dbaDatabase.TableDefs.Delete(strSpessori)
+                                        dbaDatabase.TableDefs.Delete(strTabellaLink)
                                     Catch
                                     End Try
-                                    tdfTableDef = dbaDatabase.CreateTableDef(strSpessori, Microsoft.Office.Interop.Access.Dao.TableDefAttributeEnum.dbAttachSavePWD, "DETTAGLI", strSorgente)
+                                    tdfTableDef = dbaDatabase.CreateTableDef(strTabellaLink, Microsoft.Office.Interop.Access.Dao.TableDefAttributeEnum.dbAttachSavePWD, "DETTAGLI", strSorgente)
                                     dbaDatabase.TableDefs.Append(tdfTableDef)
                                 Case "Valvole"
-                                    strSpessori = "GIRI" & astrOpere(intLoop1) & "02"
+                                    strTabellaLink = "GIRI" & astrOpere(intLoop1) & "02"
                                     Try
-                                        dbaDatabase.TableDefs.Delete(strSpessori)
+                                        dbaDatabase.TableDefs.Delete(strTabellaLink)
                                     Catch
                                     End Try
-                                    tdfTableDef = dbaDatabase.CreateTableDef(strSpessori, Microsoft.Office.Interop.Access.Dao.TableDefAttributeEnum.dbAttachSavePWD, "GIRI", strSorgente)
+                                    tdfTableDef = dbaDatabase.CreateTableDef(strTabellaLink, Microsoft.Office.Interop.Access.Dao.TableDefAttributeEnum.dbAttachSavePWD, "GIRI", strSorgente)
                                     dbaDatabase.TableDefs.Append(tdfTableDef)
                                 Case "Riduttori"
                                     ' The local name FLUIDI2002 differs from the source table name
                                     ' LINK_FLUIDI. It is the same name probed in the validity
                                     ' check.
-                                    strSpessori = "FLUIDI" & astrOpere(intLoop1) & "02"
+                                    strTabellaLink = "FLUIDI" & astrOpere(intLoop1) & "02"
                                     Try
-                                        dbaDatabase.TableDefs.Delete(strSpessori)
+                                        dbaDatabase.TableDefs.Delete(strTabellaLink)
                                     Catch
                                     End Try
-                                    tdfTableDef = dbaDatabase.CreateTableDef(strSpessori, Microsoft.Office.Interop.Access.Dao.TableDefAttributeEnum.dbAttachSavePWD, "LINK_FLUIDI", strSorgente)
+                                    tdfTableDef = dbaDatabase.CreateTableDef(strTabellaLink, Microsoft.Office.Interop.Access.Dao.TableDefAttributeEnum.dbAttachSavePWD, "LINK_FLUIDI", strSorgente)
                                     dbaDatabase.TableDefs.Append(tdfTableDef)
                             End Select
                         Next

@@ -473,8 +473,8 @@ Partial Public Class frmMain
         Dim strErr As String = ""
 
         strSQL = "SELECT Pagina, strTipoCombustibile FROM PAGINE200"
-        Dim blnChiudiCnn As Boolean = False
-        dtrLeggi = eseguiQuery(strSQL, vobjCnn, blnChiudiCnn)
+        Dim blnAlreadyOpen As Boolean = False
+        dtrLeggi = eseguiQuery(strSQL, vobjCnn, blnAlreadyOpen)
         If Not dtrLeggi Is Nothing Then
             Do While dtrLeggi.Read()
 
@@ -559,12 +559,12 @@ Partial Public Class frmMain
 
         ' The first reader is closed before the generator query opens a new one with the same
         ' connection and flag.
-        chiudiDataReader(dtrLeggi, vobjCnn, blnChiudiCnn)
+        chiudiDataReader(dtrLeggi, vobjCnn, blnAlreadyOpen)
 
 
         'generatori------------------------------------------------------------------------------------------------------
         strSQL = "SELECT Pagina, TipoCombRif, strTipoCombustibile FROM PAGINE300"
-        dtrLeggi = eseguiQuery(strSQL, vobjCnn, blnChiudiCnn)
+        dtrLeggi = eseguiQuery(strSQL, vobjCnn, blnAlreadyOpen)
         If Not dtrLeggi Is Nothing Then
             Do While dtrLeggi.Read()
 
@@ -644,7 +644,7 @@ Partial Public Class frmMain
             Loop
         End If
 
-        chiudiDataReader(dtrLeggi, vobjCnn, blnChiudiCnn)
+        chiudiDataReader(dtrLeggi, vobjCnn, blnAlreadyOpen)
 
     End Sub
 

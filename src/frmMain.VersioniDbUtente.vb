@@ -304,10 +304,10 @@ Partial Public Class frmMain
     ''' <remarks></remarks>
     Friend Function GetVersioneUS_SQLCE() As String
         Dim strVer As String = ""
-        Dim blnOpenedCnn As Boolean
+        Dim blnAlreadyOpen As Boolean
         Dim cnnDB As DbConnection = apriConnessioneDB(AddSlash(mstrArchUsPath) & ECARCH_USDB_NAME_SQLCE)
 
-        Call apriConnessione(cnnDB, blnOpenedCnn)
+        Call apriConnessione(cnnDB, blnAlreadyOpen)
         If ((Not cnnDB Is Nothing) AndAlso _
             (cnnDB.State = ConnectionState.Open)) Then
             ' The version is read and compared as text. For example, "2.10" and "2.1" are
@@ -329,13 +329,13 @@ Partial Public Class frmMain
     ''' <remarks></remarks>
     Friend Function CheckVersioneUS_SQLCE(Optional vblnShowError As Boolean = True) As Boolean
         Dim strVer As String = ""
-        Dim s As String = ""
+        Dim strMsg As String = ""
         Dim blnRet As Boolean = True
-        Dim blnOpenedCnn As Boolean
+        Dim blnAlreadyOpen As Boolean
         ' The connection is always closed before returning, whether or not the upgrade succeeded.
         Dim cnnDB As DbConnection = apriConnessioneDB(AddSlash(mstrArchUsPath) & ECARCH_USDB_NAME_SQLCE)
 
-        Call apriConnessione(cnnDB, blnOpenedCnn)
+        Call apriConnessione(cnnDB, blnAlreadyOpen)
         If ((Not cnnDB Is Nothing) AndAlso _
             (cnnDB.State = ConnectionState.Open)) Then
 
@@ -367,10 +367,10 @@ Partial Public Class frmMain
             ' In each case the result is False.
             If strVer <> DB_CURRENT_VERSION Then
                 If (vblnShowError) Then
-                    s = ECStringFormat(My.Resources.strDbErr05, DB_CURRENT_VERSION, strVer) & ECStringFormat("\n\n") & ECStringFormat(My.Resources.strDbErrPaths, AddSlash(Me.mstrArchUsPath))
+                    strMsg = ECStringFormat(My.Resources.strDbErr05, DB_CURRENT_VERSION, strVer) & ECStringFormat("\n\n") & ECStringFormat(My.Resources.strDbErrPaths, AddSlash(Me.mstrArchUsPath))
                     ' The message needs both vblnShowError and a non-silent form. The False result
                     ' is set either way.
-                    If (Not Me.mblnSilent) Then MsgBox(s, MsgBoxStyle.Exclamation, My.Resources.strMsgboxTitle)
+                    If (Not Me.mblnSilent) Then MsgBox(strMsg, MsgBoxStyle.Exclamation, My.Resources.strMsgboxTitle)
                 End If
 
                 blnRet = False
@@ -413,30 +413,30 @@ Partial Public Class frmMain
     ''' CheckVersioneUS_SQLCE, and its target matches the version that method expects.
     ''' </summary>
     Private Function AggiornaDBUtenteSqlCe2_13to2_14(ByVal vobjCnn As DbConnection) As Boolean
-        Dim cmdSQL As String
+        Dim strSQL As String
         Dim strMsg As String = ""
 
         Try
             ' Aggiunge campo a tabella PAGINE2900 (DB Ditte)
-            cmdSQL = "ALTER TABLE PAGINE2900 ADD COLUMN LuogoIscrAlboArtigiani nvarchar(200) NULL"
+            strSQL = "ALTER TABLE PAGINE2900 ADD COLUMN LuogoIscrAlboArtigiani nvarchar(200) NULL"
             If Not EsisteCampo(vobjCnn, "PAGINE2900", "LuogoIscrAlboArtigiani") Then
-                strMsg = eseguiComandoSQL(cmdSQL, vobjCnn)
+                strMsg = eseguiComandoSQL(strSQL, vobjCnn)
                 ' eseguiComandoSQL reports failure as a non-empty message. Throwing here sends every
                 ' failure to the single Catch, which returns False.
                 If (strMsg.Length > 0) Then Throw New Exception(strMsg)
             End If
 
             ' Aggiunge campo a tabella PAGINE2900 (DB Ditte)
-            cmdSQL = "ALTER TABLE PAGINE2900 ADD COLUMN NumIscrAlboArtigiani nvarchar(100) NULL"
+            strSQL = "ALTER TABLE PAGINE2900 ADD COLUMN NumIscrAlboArtigiani nvarchar(100) NULL"
             If Not EsisteCampo(vobjCnn, "PAGINE2900", "NumIscrAlboArtigiani") Then
-                strMsg = eseguiComandoSQL(cmdSQL, vobjCnn)
+                strMsg = eseguiComandoSQL(strSQL, vobjCnn)
                 If (strMsg.Length > 0) Then Throw New Exception(strMsg)
             End If
 
             ' Aggiunge campo a tabella DATI2901 (DB Ditte)
-            cmdSQL = "ALTER TABLE DATI2901 ADD COLUMN TelefonoCell nvarchar(50) NULL"
+            strSQL = "ALTER TABLE DATI2901 ADD COLUMN TelefonoCell nvarchar(50) NULL"
             If Not EsisteCampo(vobjCnn, "DATI2901", "TelefonoCell") Then
-                strMsg = eseguiComandoSQL(cmdSQL, vobjCnn)
+                strMsg = eseguiComandoSQL(strSQL, vobjCnn)
                 If (strMsg.Length > 0) Then Throw New Exception(strMsg)
             End If
 
@@ -458,35 +458,35 @@ Partial Public Class frmMain
     ''' <returns></returns>
     ''' <remarks></remarks>
     Private Function AggiornaDBUtenteSqlCe2_12to2_13(ByVal vobjCnn As DbConnection) As Boolean
-        Dim cmdSQL As String
+        Dim strSQL As String
         Dim strMsg As String = ""
 
         Try
             ' Aggiunge campo a tabella PAGINE2900 (DB Ditte)
-            cmdSQL = "ALTER TABLE PAGINE2900 ADD COLUMN TipoDittaAltro nvarchar(100) NULL"
+            strSQL = "ALTER TABLE PAGINE2900 ADD COLUMN TipoDittaAltro nvarchar(100) NULL"
             If Not EsisteCampo(vobjCnn, "PAGINE2900", "TipoDittaAltro") Then
-                strMsg = eseguiComandoSQL(cmdSQL, vobjCnn)
+                strMsg = eseguiComandoSQL(strSQL, vobjCnn)
                 If (strMsg.Length > 0) Then Throw New Exception(strMsg)
             End If
 
             ' Aggiunge campo a tabella DATI2901 (DB Ditte)
-            cmdSQL = "ALTER TABLE DATI2901 ADD COLUMN TipoAlbo integer NULL"
+            strSQL = "ALTER TABLE DATI2901 ADD COLUMN TipoAlbo integer NULL"
             If Not EsisteCampo(vobjCnn, "DATI2901", "TipoAlbo") Then
-                strMsg = eseguiComandoSQL(cmdSQL, vobjCnn)
+                strMsg = eseguiComandoSQL(strSQL, vobjCnn)
                 If (strMsg.Length > 0) Then Throw New Exception(strMsg)
             End If
 
             ' Aggiunge campo a tabella DATI2901 (DB Ditte)
-            cmdSQL = "ALTER TABLE DATI2901 ADD COLUMN CodiceFiscale nvarchar(20) NULL"
+            strSQL = "ALTER TABLE DATI2901 ADD COLUMN CodiceFiscale nvarchar(20) NULL"
             If Not EsisteCampo(vobjCnn, "DATI2901", "CodiceFiscale") Then
-                strMsg = eseguiComandoSQL(cmdSQL, vobjCnn)
+                strMsg = eseguiComandoSQL(strSQL, vobjCnn)
                 If (strMsg.Length > 0) Then Throw New Exception(strMsg)
             End If
 
             ' Aggiunge campo a tabella Immagini 2203 (DB Preventivi Addizionali)
-            cmdSQL = "ALTER TABLE IMMAGINI2203 ADD COLUMN Descrizione01 nvarchar(255) NULL"
+            strSQL = "ALTER TABLE IMMAGINI2203 ADD COLUMN Descrizione01 nvarchar(255) NULL"
             If Not EsisteCampo(vobjCnn, "IMMAGINI2203", "Descrizione01") Then
-                strMsg = eseguiComandoSQL(cmdSQL, vobjCnn)
+                strMsg = eseguiComandoSQL(strSQL, vobjCnn)
                 If (strMsg.Length > 0) Then Throw New Exception(strMsg)
             End If
 
