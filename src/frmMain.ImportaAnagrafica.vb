@@ -21,7 +21,7 @@ Partial Public Class frmMain
 
         Dim w_IDDitta As Integer = 10
         Dim w_LastDittaImp As Integer = -1
-        Dim w_vl As New Integer
+        Dim w_vl As Integer
         Dim w_np As Integer
         Dim w_ditte As Integer = 0
         Dim w_operatori As Integer = 0
